@@ -1,0 +1,24 @@
+Module Module1
+    Public Sub Main()
+        ' Создание собственного экземпляра класса процессора...
+        Dim rClass As New CACADProcessor
+
+        ' use words...
+        With rClass
+            If .ACADHelperLoadCMD() Then
+                If .ProcessACADFile() Then
+                    ' this is not a real ACAD Process exiting...
+                    .CloseHelperApp(True)
+                Else
+                    ' WHAT's HAPPENED HERE???
+                    .CloseHelperApp(False)
+                End If
+            End If
+        End With
+
+        ' Runs on every path, both after ACADHelperLoadCMD fails and after the CloseHelperApp call
+        ' above.
+        rClass.CloseHelperApp(False)
+    End Sub
+
+End Module
