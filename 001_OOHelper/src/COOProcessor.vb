@@ -142,8 +142,8 @@ Class COOProcessor
         Dim sPageList As String = "" 'These pages should be kept in mind as document pages "counted from 0" ! ! !
 
         For i = 0 To nPageRangesInCollection - 1
-            nFirstPageIndex = Maximum(0, m_PagesRange.GeItem(i).nFirst)
-            nLastPageIndex = m_PagesRange.GeItem(i).nLast
+            nFirstPageIndex = CMath.Maximum(0, m_PagesRange.GeItem(i).m_nFirst)
+            nLastPageIndex = m_PagesRange.GeItem(i).m_nLast
 
             ' A range starting past that bound ends the loop, so it and all later ranges are
             ' dropped while earlier ones stay in the list.
@@ -199,27 +199,27 @@ Class COOProcessor
     ''' </summary>
     Public Sub ReleaseCOMServer(ByRef oDoc As Object, ByRef oDesk As Object, ByRef oSM As Object)
         Try
-            If Runtime.InteropServices.Marshal.IsComObject(oDoc) Then
+            If IsComObject(oDoc) Then
                 oDoc.Close(False)
                 'There are two types of documents in UNO: The real document you work with and a UI representation
                 'of the document, which contains its current view.
-                Runtime.InteropServices.Marshal.FinalReleaseComObject(oDoc)
+                FinalReleaseComObject(oDoc)
             End If
         Catch ex As Exception
             SpannedMsgToLog("ReleaseCOMServer() is unable to close oDoc. Exception message: '" & ex.Message & "'")
         End Try
 
         Try
-            If Runtime.InteropServices.Marshal.IsComObject(oDesk) Then
+            If IsComObject(oDesk) Then
                 oDesk.terminate ' Not sure this really requires, shutdown completes after closing each components
-                Runtime.InteropServices.Marshal.FinalReleaseComObject(oDesk)
+                FinalReleaseComObject(oDesk)
             End If
         Catch ex As Exception
             SpannedMsgToLog("ReleaseCOMServer() is unable to close oDesk. Exception message: '" & ex.Message & "'")
         End Try
 
         Try
-            If Runtime.InteropServices.Marshal.IsComObject(oSM) Then Runtime.InteropServices.Marshal.FinalReleaseComObject(oSM)
+            If IsComObject(oSM) Then FinalReleaseComObject(oSM)
             ' Collect and wait for finalizers so wrappers that are no longer reachable let go of
             ' their COM objects now rather than at process exit.
             GC.Collect()

@@ -31,11 +31,11 @@ Public Class CFileTools : Inherits CLogging
         Return sSrcPath.Substring(nExtPos)
     End Function
     ''' <summary>
-    ''' Only a backslash counts as a separator; without one the whole string is returned.
+    ''' A backslash or a slash counts as a separator; without one the whole string is returned.
     ''' </summary>
     Function GetFileNameExt(ByRef sSrcPath As String) As String
         If IsNothing(sSrcPath) Then Return Nothing
-        Return sSrcPath.Substring(sSrcPath.LastIndexOf("\") + 1)
+        Return sSrcPath.Substring(sSrcPath.LastIndexOfAny({"\"c, "/"c}) + 1)
     End Function
     ''' <summary>
     ''' Only the last dot is cut, so "report.v2.docx" gives "report.v2".

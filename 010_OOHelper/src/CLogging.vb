@@ -26,10 +26,10 @@ Public Class CLogging
     End Sub
 
     ''' <summary>
-    ''' Only a backslash separates; returns "" when there is none. sSrcPath must not be Nothing.
+    ''' A backslash or a slash separates; returns "" when there is none. sSrcPath must not be Nothing.
     ''' </summary>
     Public Function GetFileDirectory(ByRef sSrcPath As String) As String
-        Dim nDirPos As Integer = sSrcPath.LastIndexOf("\")
+        Dim nDirPos As Integer = sSrcPath.LastIndexOfAny({"\"c, "/"c})
         If nDirPos < 0 Then Return ""
         Return sSrcPath.Substring(0, nDirPos)
 
