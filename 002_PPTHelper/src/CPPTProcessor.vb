@@ -142,7 +142,7 @@ Class CPPTProcessor
         End Try
 
         Try
-            If System.Runtime.InteropServices.Marshal.IsComObject(ItfPresentations) = True Then
+            If Me.IsComObject(ItfPresentations) = True Then
                 Me.SpannedMsgToLog("ProcessPPTFile(): Document is loaded: '" & m_sDocumentFile & "'.")
                 Try
                     ' Val reads the leading number of Version, so "12.0" gives 12. Final is
@@ -171,7 +171,7 @@ Class CPPTProcessor
                 ItfPresentations.Close()
                 ' This drops the runtime wrapper of the presentation before the application itself
                 ' is released below.
-                System.Runtime.InteropServices.Marshal.FinalReleaseComObject(ItfPresentations)
+                Me.FinalReleaseComObject(ItfPresentations)
             End If
 
         Catch ex As Exception
@@ -234,8 +234,8 @@ Class CPPTProcessor
             If nRangesQuantity > 0 Then
                 nSlidesQuantity = itfPresentation.Slides.Count
                 For i As Integer = 0 To nRangesQuantity - 1
-                    nRangeFirst = Me.Maximum(1, m_SlidesRange.GeItem(i).nFirst)
-                    nRangeLast = m_SlidesRange.GeItem(i).nLast
+                    nRangeFirst = CMath.Maximum(1, m_SlidesRange.GeItem(i).m_nFirst)
+                    nRangeLast = m_SlidesRange.GeItem(i).m_nLast
                     If nRangeFirst > nSlidesQuantity Then
                         Me.SpannedMsgToLog(" PrintPPTFile(): Slides range '" & nRangeFirst & "-" & nRangeLast & "' is out of the document!")
                         Exit For
@@ -282,8 +282,8 @@ Class CPPTProcessor
             If nRangesQuantity > 0 Then
                 nSlidesQuantity = itfPresentation.Slides.Count
                 For i As Integer = 0 To nRangesQuantity - 1
-                    nRangeFirst = Me.Maximum(1, m_SlidesRange.GeItem(i).nFirst)
-                    nRangeLast = m_SlidesRange.GeItem(i).nLast
+                    nRangeFirst = CMath.Maximum(1, m_SlidesRange.GeItem(i).m_nFirst)
+                    nRangeLast = m_SlidesRange.GeItem(i).m_nLast
                     If nRangeFirst > nSlidesQuantity Then
                         Me.SpannedMsgToLog(" ConvertPPTFile(): Slides range '" & nRangeFirst & "-" & nRangeLast & "' is out of the document!")
                         Exit For

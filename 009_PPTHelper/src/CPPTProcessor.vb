@@ -186,7 +186,7 @@ Partial Class CPPTProcessor : Inherits CCommon
 
         Try
             ' If Open did not return a COM object, no action runs and the result stays False.
-            If Marshal.IsComObject(objPresentation) Then
+            If IsComObject(objPresentation) Then
 
                 SpannedMsgToLog("ProcessPPTFile(): Document is loaded: '" & sOpenningFilePath & "'.")
 
@@ -221,7 +221,7 @@ Partial Class CPPTProcessor : Inherits CCommon
                 objPresentation.Close()
                 ' Releases the runtime wrapper at once instead of waiting for a collection, so
                 ' the COM reference count can reach zero.
-                Marshal.FinalReleaseComObject(objPresentation)
+                FinalReleaseComObject(objPresentation)
                 System.GC.Collect()
                 System.GC.WaitForPendingFinalizers()
 
