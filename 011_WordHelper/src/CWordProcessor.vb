@@ -1,7 +1,7 @@
 Option Explicit On
 
 Imports System.Diagnostics.Debug
-Imports WordHelper.CMath
+Imports OOHelper.CMath
 Imports System.Runtime
 
 ''' <summary>
@@ -178,7 +178,7 @@ Class CWordProcessor
 
         Try
             SpannedMsgToLog("OpenWordFile(): before 'IsComObject(WordDoc)' call.")
-            If (False = Runtime.InteropServices.Marshal.IsComObject(WordDoc)) Then
+            If (False = IsComObject(WordDoc)) Then
                 Throw New System.Exception("WordDoc is not a COM object!")
             End If
             SpannedMsgToLog("OpenWordFile(): Document is loaded: '" & sProcessableDocument & "'.")
@@ -194,7 +194,7 @@ Class CWordProcessor
                     Try
                         WordDoc.Saved = True
                         WordDoc.Close(wdDoNotSaveChanges)
-                        Runtime.InteropServices.Marshal.FinalReleaseComObject(WordDoc)
+                        FinalReleaseComObject(WordDoc)
                     Catch ex As Exception
                         ErrorMsgToLog("OpenWordFile(): failed attempt in skiping Word document activation! Exception message: '" & ex.Message & "'.")
                     End Try
@@ -320,7 +320,7 @@ Class CWordProcessor
                 'Создание резервной копии файла.
                 WordDoc.SaveAs(sBackupFile)
                 WordDoc.Close(wdDoNotSaveChanges)
-                Runtime.InteropServices.Marshal.FinalReleaseComObject(WordDoc)
+                FinalReleaseComObject(WordDoc)
                 WordDoc = Nothing
 
                 'удаление обрабатываемого файла.
@@ -334,7 +334,7 @@ Class CWordProcessor
                 End If
                 WordDoc.SaveAs(sProcessableDocument)
                 WordDoc.Close(wdDoNotSaveChanges)
-                Runtime.InteropServices.Marshal.FinalReleaseComObject(WordDoc)
+                FinalReleaseComObject(WordDoc)
                 WordDoc = Nothing
 
                 'удаление резервной копии.
@@ -369,7 +369,7 @@ Class CWordProcessor
                 SpannedMsgToLog("ProcessWordFile(): try close Word document.")
                 WordDoc.Saved = True
                 WordDoc.Close(wdDoNotSaveChanges)
-                Runtime.InteropServices.Marshal.FinalReleaseComObject(WordDoc)
+                FinalReleaseComObject(WordDoc)
                 WordDoc = Nothing
             Catch ex As Exception
                 ErrorMsgToLog("ProcessWordFile(): Word document closing failed! Exception message: '" & ex.Message & "'.")
@@ -466,8 +466,9 @@ Class CWordProcessor
                         ' counting and does not stop printing.
                         nTotalPagesNum = CInt(WordDoc.ComputeStatistics(wdStatisticPages))
                         ' Pages handled times copies. For example, range 3 to 9999999 on a 10-page
-                        ' document with 2 copies adds min(min(9999999, 10) - 3 + 1, 10) * 2 = 16.
-                        m_ProcessedPagesCounter += Minimum((Minimum(Convert.ToInt32(sPrintEnd), nTotalPagesNum) - Convert.ToInt32(sPrintstart) + 1), nTotalPagesNum) * m_nCopiesToPrint
+                        ' document with 2 copies adds min(min(9999999, 10) - 3 + 1, 10) * 2 = 16. Page 0
+                        ' counts from page 1, and a range past the last page adds nothing.
+                        m_ProcessedPagesCounter += Maximum(0, Minimum((Minimum(Convert.ToInt32(sPrintEnd), nTotalPagesNum) - Maximum(1, Convert.ToInt32(sPrintstart)) + 1), nTotalPagesNum)) * m_nCopiesToPrint
 
                     Catch pEx1 As Exception
                         ErrorMsgToLog(" PrintWordFile(): Unable to calculate processed pages quantity! Exception message = '" & pEx1.Message & "'.")
@@ -528,8 +529,8 @@ Class CWordProcessor
                             sPrintEnd = CStr(nTotalPagesNum)
                         End If
                         ' For example, with a 10-page document, range 3 to -1 makes sPrintEnd 10
-                        ' and adds min(10, 8) = 8. Range 0 to -1 gives 11, which is capped to 10.
-                        m_ProcessedPagesCounter += CMath.Minimum(CInt(nTotalPagesNum), (Convert.ToInt32(sPrintEnd) - Convert.ToInt32(sPrintStart)) + 1)
+                        ' and adds min(10, 8) = 8. Start 0 counts from page 1, as the export does.
+                        m_ProcessedPagesCounter += CMath.Minimum(CInt(nTotalPagesNum), (Convert.ToInt32(sPrintEnd) - Maximum(1, Convert.ToInt32(sPrintStart))) + 1)
 
                         SpannedMsgToLog(" ConvertWordFile(): ExportWordFile() succeed")
                     Else
