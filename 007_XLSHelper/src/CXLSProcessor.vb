@@ -371,7 +371,7 @@ Partial Class CXLSProcessor
         End Try
 
         Try
-            If System.Runtime.InteropServices.Marshal.IsComObject(itfxlWBook) Then
+            If IsComObject(itfxlWBook) Then
                 SpannedMsgToLog("ProcessExcelFile(): Document is loaded: '" + sDocFile + "'.")
                 Select Case m_sHelperAction
                     Case m_sPRINT
@@ -394,9 +394,9 @@ Partial Class CXLSProcessor
                 ' alive by stale wrappers.
                 itfxlWBook.Saved = True
                 itfxlWBook.Close(False)
-                System.Runtime.InteropServices.Marshal.FinalReleaseComObject(itfxlWBook)
+                FinalReleaseComObject(itfxlWBook)
                 itfxlWbooks.Close()
-                System.Runtime.InteropServices.Marshal.FinalReleaseComObject(itfxlWbooks)
+                FinalReleaseComObject(itfxlWbooks)
                 GC.Collect()
                 GC.WaitForPendingFinalizers()
             End If
@@ -484,7 +484,7 @@ Partial Class CXLSProcessor
                     ' The start is clamped to at least 1. A negative or too large end is taken
                     ' as 32767, so an open-ended range exports to the last page. Range 3 with
                     ' end -1 becomes 3-32767.
-                    nStart = CInt(CMath.Maximum(1, m_PagesRange.GeItem(nRngCounter).m_nFirst))
+                    nStart = CInt(OOHelper.CMath.Maximum(1, m_PagesRange.GeItem(nRngCounter).m_nFirst))
                     nEnd = m_PagesRange.GeItem(nRngCounter).m_nLast
                     If nStart > nMaxPageNumber Then
                         SpannedMsgToLog(" ConvertExcelFile(): Pages range '" + CStr(nStart) + "-" + CStr(nEnd) + "' is out of the document!")
