@@ -125,13 +125,13 @@ Class CAcrobatProcessor
             End If
         Catch ex As Exception
             ErrorMsgToLog("ProcessAcrobatFile(): '" & sPDFFile_ & "' file loading failed! Exception message: '" & ex.Message & "'.")
-            Runtime.InteropServices.Marshal.FinalReleaseComObject(AVDocument)
+            FinalReleaseComObject(AVDocument)
             ReleaseCOMServerObject()
             RemoveFile(sPDFFile_)
             Exit Function
         End Try
         Try
-            If Runtime.InteropServices.Marshal.IsComObject(AVDocument) Then
+            If IsComObject(AVDocument) Then
                 SpannedMsgToLog("ProcessAcrobatFile(): Document is loaded: '" & sPDFFile_ & "'.")
                 If m_sHelperAction = m_sPRINT Then
                     ProcessAcrobatFile = PrintAcrobatFile(AVDocument)
@@ -140,7 +140,7 @@ Class CAcrobatProcessor
                 End If
                 ' Closes without a save prompt before the reference is released.
                 AVDocument.Close(True) 'AVDocument.Close( no_prompt == true )
-                Runtime.InteropServices.Marshal.FinalReleaseComObject(AVDocument)
+                FinalReleaseComObject(AVDocument)
             End If
         Catch ex As Exception
             ErrorMsgToLog("ProcessAcrobatFile(): failed attempt in accessing to Acrobat document! Exception message: '" & ex.Message & "'.")
@@ -250,8 +250,8 @@ Class CAcrobatProcessor
             If nCount > 0 Then
                 Dim nMax As Integer = nMaxPages
                 For i = 0 To nCount - 1
-                    Dim nFirstPage As Integer = CInt(CMath.Maximum(1, m_PagesRange.GeItem(i).nFirst))
-                    Dim nLastPage As Integer = m_PagesRange.GeItem(i).nLast
+                    Dim nFirstPage As Integer = CInt(CMath.Maximum(1, m_PagesRange.GeItem(i).m_nFirst))
+                    Dim nLastPage As Integer = m_PagesRange.GeItem(i).m_nLast
                     ' A range starting past the end stops the loop, so any later ranges are
                     ' not printed either.
                     If nFirstPage > nMax Then
@@ -271,9 +271,9 @@ Class CAcrobatProcessor
                         SpannedMsgToLog(" PrintAcrobatFile(): try call print()")
                         jsObj.print(pp)
                         SpannedMsgToLog(" PrintAcrobatFile(): print() succeed")
-                        ' Adds pages times requested copies, so range 3-5 with 2 copies adds
-                        ' 6.
-                        m_ProcessedPagesCounter += (nLastPage - nFirstPage + 1) * m_nCopiesToPrint
+                        ' Adds pages times the copies this call prints, so range 3-5 with 2
+                        ' copies adds 6.
+                        m_ProcessedPagesCounter += (nLastPage - nFirstPage + 1) * pp.NumCopies
                         PrintTheDocument = True
                     End If
                 Next
