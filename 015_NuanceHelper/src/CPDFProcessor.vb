@@ -108,14 +108,14 @@ Class CPDFProcessor : Inherits CCommon
             'When the reference count drops to 0 the COM object is released by its controlling system.
 
             'To determine if your m_Object reference is one of these objects, call IsComObject.
-            If (Not Runtime.InteropServices.Marshal.IsComObject(m_SrvObject)) Then
+            If (Not IsComObject(m_SrvObject)) Then
                 ' Only logged; the non-COM object still goes on to FinalReleaseComObject, which
                 ' throws into the Catch below.
                 SpannedMsgToLog("ReleaseNuanceCOMServerObject() failed: IsComObject(m_SrvObject) = False")
             End If
 
             NuanceQuit(m_SrvObject)
-            System.Runtime.InteropServices.Marshal.FinalReleaseComObject(m_SrvObject)
+            FinalReleaseComObject(m_SrvObject)
 
             ' Collecting and waiting for finalizers releases RCWs left unreachable, such as the
             ' GetDDDoc result, so the app can really exit.
@@ -180,7 +180,7 @@ Class CPDFProcessor : Inherits CCommon
         Try
             ' PrintPDFFile runs only when the document is a live COM object; otherwise the result
             ' stays False.
-            If (Runtime.InteropServices.Marshal.IsComObject(PDFDoc)) Then
+            If (IsComObject(PDFDoc)) Then
                 SpannedMsgToLog("ProcessPDFFile(): Document is loaded: '" & sProcessableFile & "'.")
 
                 'make the PDF write:
@@ -196,7 +196,7 @@ Class CPDFProcessor : Inherits CCommon
             PDFDoc.Close(-1)
             ' The document is released before the app, so the app is not left holding an open
             ' document while it quits.
-            Runtime.InteropServices.Marshal.FinalReleaseComObject(PDFDoc)
+            FinalReleaseComObject(PDFDoc)
         Catch currErr As Exception
             SpannedMsgToLog("ProcessPDFFile(): Word document closing failed! Exception message: '" & currErr.Message & "'.")
         End Try
@@ -264,12 +264,12 @@ Class CPDFProcessor : Inherits CCommon
                         For nRangeIndex = 0 To nTotalQuantityOfPages - 1 Step 1
                             ' Ranges are 1-based; range 3-5 becomes pages 2..4, and a first page
                             ' below 1 is clamped to page 1.
-                            nFromPage = Maximum(1, m_PagesRange.GeItem(nRangeIndex).nFirst) - 1 '0-based page numbers
-                            nToPage = m_PagesRange.GeItem(nRangeIndex).nLast - 1
+                            nFromPage = OOHelper.CMath.Maximum(1, m_PagesRange.GeItem(nRangeIndex).m_nFirst) - 1 '0-based page numbers
+                            nToPage = m_PagesRange.GeItem(nRangeIndex).m_nLast - 1
 
                             ' Exit For leaves the whole range loop, so later ranges in this copy
                             ' are skipped too.
-                            If (nFromPage > nPageCount) Then
+                            If (nFromPage >= nPageCount) Then
                                 SpannedMsgToLog(" PrintPDFFile(): Pages range '" & nFromPage & "-" & nToPage & "' is out of the document!")
                                 Exit For '/leave the loop for particular range
                             End If '///' If (nFromPage > nPageCount) Then
@@ -292,10 +292,10 @@ Class CPDFProcessor : Inherits CCommon
                     ' before the next range. Range 1-2 with 2 copies gives pages 1, 2, 1, 2 as
                     ' four jobs.
                     For nRangeIndex = 0 To nTotalQuantityOfPages - 1 Step 1
-                        nFromPage = Maximum(1, m_PagesRange.GeItem(nRangeIndex).nFirst) - 1 '0-based page numbers
-                        nToPage = m_PagesRange.GeItem(nRangeIndex).nLast - 1
+                        nFromPage = OOHelper.CMath.Maximum(1, m_PagesRange.GeItem(nRangeIndex).m_nFirst) - 1 '0-based page numbers
+                        nToPage = m_PagesRange.GeItem(nRangeIndex).m_nLast - 1
 
-                        If (nFromPage > nPageCount) Then
+                        If (nFromPage >= nPageCount) Then
                             SpannedMsgToLog(" PrintPDFFile(): Pages range '" & nFromPage & "-" & nToPage & "' is out of the document!")
                             Exit For '/leave the loop for particular range
                         End If '///' If (nFromPage > nPageCount) Then
