@@ -103,18 +103,18 @@ Public Class CCommon : Inherits CFileTools
 
     ''' <summary>
     ''' Type.GetTypeFromProgID first; where the platform has no COM registry, the class marked with
-    ''' that ProgId in the program or an assembly it references.
+    ''' that ProgId in the program or an assembly in its folder.
     ''' </summary>
     Public Function GetTypeFromProgID(ByVal sProgID As String, Optional ByVal bThrowOnError As Boolean = False) As Type
         Try
             Return Type.GetTypeFromProgID(sProgID, bThrowOnError)
         Catch ex As NotImplementedException
         End Try
-        Dim oEntry As Assembly = Assembly.GetEntryAssembly()
-        Dim aAssemblies As New List(Of Assembly) From {oEntry}
-        For Each oName As AssemblyName In oEntry.GetReferencedAssemblies()
+        ' The program's folder, not its references: the compiler drops a reference no code names.
+        Dim aAssemblies As New List(Of Assembly) From {Assembly.GetEntryAssembly()}
+        For Each sDll As String In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll")
             Try
-                aAssemblies.Add(Assembly.Load(oName))
+                aAssemblies.Add(Assembly.LoadFrom(sDll))
             Catch ex As Exception
             End Try
         Next

@@ -35,7 +35,7 @@ Public Class Application
     ''' Printing on a named printer makes it the active one; only an installed printer is taken.
     ''' </summary>
     Friend Sub SetActivePrinter(ByVal sPrinter As String)
-        If Not Drawing.Printing.PrinterSettings.InstalledPrinters.Cast(Of String)().Contains(sPrinter) Then Throw New COMException("There is no printer '" & sPrinter & "'.")
+        If Not Journal.IsPrinterInstalled(sPrinter) Then Throw New COMException("There is no printer '" & sPrinter & "'.")
         _ActivePrinter = sPrinter
     End Sub
 

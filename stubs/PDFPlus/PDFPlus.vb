@@ -1,7 +1,6 @@
 ' Stand-in for the PDFPlus interop types (App, AppClass, DVDoc and the document GetDDDoc gives), not
 ' the program's code: only the members NuanceHelper calls. Calls are recorded in the stub journal
 ' (see StubJournal).
-Imports System.Drawing.Printing
 Imports System.IO
 Imports System.Runtime.InteropServices
 Imports Stubs
@@ -54,8 +53,6 @@ Public Class DVDoc
     Public Function PrintPagesSilent(ByVal nFrom As Integer, ByVal nTo As Integer, ByVal nPSLevel As Integer, ByVal nBinaryOK As Integer, ByVal nShrinkToFit As Integer) As Boolean
         Dim nPages As Integer = GetDDDoc().GetNumPages()
         If nFrom < 0 Or nTo >= nPages Or nFrom > nTo Then Throw New COMException("Pages " & nFrom & "-" & nTo & " are not in the document (" & nPages & " pages).")
-        ' Mono keeps the default printer it read first until the printer list is read again.
-        If PrinterSettings.InstalledPrinters.Count = 0 Then Throw New COMException("No printer is installed.")
         Journal.Record("PrintPagesSilent", "Printer=" & Journal.DefaultPrinterName(), "Pages=" & nFrom & "-" & nTo, "PSLevel=" & nPSLevel, "BinaryOK=" & nBinaryOK, "ShrinkToFit=" & nShrinkToFit)
         Return True
     End Function

@@ -135,7 +135,7 @@ Public Class PrintOptions
             Return Me.m_sActivePrinter
         End Get
         Set(ByVal sPrinter As String)
-            If Not System.Drawing.Printing.PrinterSettings.InstalledPrinters.Cast(Of String)().Contains(sPrinter) Then Throw New COMException("Printer '" & sPrinter & "' is not installed.")
+            If Not Journal.IsPrinterInstalled(sPrinter) Then Throw New COMException("Printer '" & sPrinter & "' is not installed.")
             Me.m_sActivePrinter = sPrinter
         End Set
     End Property

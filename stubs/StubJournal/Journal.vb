@@ -27,9 +27,15 @@ Public Class Journal
     End Sub
 
     ''' <summary>
-    ''' The printer System.Drawing (CUPS here) reports as the default now.
+    ''' The printer System.Drawing (CUPS here) reports as the default now. Mono keeps the default it
+    ''' read first; listing the printers reads it anew.
     ''' </summary>
+    Public Shared Function IsPrinterInstalled(ByVal sPrinter As String) As Boolean
+        Return System.Drawing.Printing.PrinterSettings.InstalledPrinters.Cast(Of String)().Contains(sPrinter)
+    End Function
+
     Public Shared Function DefaultPrinterName() As String
+        Dim nInstalled As Integer = System.Drawing.Printing.PrinterSettings.InstalledPrinters.Count
         Return New System.Drawing.Printing.PrinterSettings().PrinterName
     End Function
 End Class

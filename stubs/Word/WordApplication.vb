@@ -36,7 +36,7 @@ Partial Public Class Application
             Return Me.m_sActivePrinter
         End Get
         Set(ByVal sPrinter As String)
-            If Not Drawing.Printing.PrinterSettings.InstalledPrinters.Cast(Of String)().Contains(sPrinter) Then Throw New COMException("There is no printer '" & sPrinter & "'.")
+            If Not Journal.IsPrinterInstalled(sPrinter) Then Throw New COMException("There is no printer '" & sPrinter & "'.")
             Me.m_sActivePrinter = sPrinter
         End Set
     End Property
