@@ -189,7 +189,7 @@ Class CCorelProcessor
         ' if file was opened succesfully trying to process it
         Try
             ' check is Object created successfully or not
-            If Marshal.IsComObject(cdrFile) Then
+            If IsComObject(cdrFile) Then
                 ' The action runs only when OpenDocument returned a COM object. Otherwise bResult
                 ' stays False.
                 SpannedMsgToLog("ProcessCorelFile(): Document is loaded: '" & sOpenFileName & "'.")
@@ -217,7 +217,7 @@ Class CCorelProcessor
             ' Close runs whatever the action's outcome. FinalReleaseComObject drops every runtime
             ' reference to the document before the server is released.
             cdrFile.Close()
-            Marshal.FinalReleaseComObject(cdrFile)
+            FinalReleaseComObject(cdrFile)
         Catch ex As Exception
             SpannedMsgToLog("ProcessCorelFile(): Corel document closing failed! Exception message: '" & ex.Message & "'.")
         End Try

@@ -136,7 +136,8 @@ Friend Class CPrinterInfo
 
     Public Function GetDefaultPrinterName() As String
         ' A new PrintDocument is bound to the current default printer. An invalid or empty name
-        ' gives Nothing.
+        ' gives Nothing. Mono keeps the default it read first; listing the printers reads it anew.
+        Dim nInstalled As Integer = PrinterSettings.InstalledPrinters.Count
         Dim p As New PrintDocument
         Dim sDefaultPrinter As String = Nothing
         If p.PrinterSettings.IsValid Then
