@@ -191,7 +191,7 @@ Friend Class CACADProcessor : Inherits CCommon
             SpannedMsgToLog("RequestACADInstance() - attempt to call GetTypeFromProgID('" & sProgID & "')")
             ' With throwOnError True, an unregistered ProgID lands in the Catch instead of
             ' returning Nothing.
-            typACAD = Type.GetTypeFromProgID(sProgID, True)
+            typACAD = GetTypeFromProgID(sProgID, True)
         Catch ex As Exception
             ErrorMsgToLog("RequestACADInstance failed! ACAD is not installed? Exception message: '" & ex.Message & "'")
             Return False
@@ -445,7 +445,7 @@ Friend Class CACADProcessor : Inherits CCommon
 
                 ' get paper orientation: Portrait or Landscape?
                 ' if width is greater than height - turn 270 deg rotation to print/preview in Landscape
-                If (m_Drawing.Width > m_Drawing.Height) And (cPrinterInfo.GetPaperOrientation(m_sPrinterName) = ACADHelper.CPrinterInfo.PageOrientation.Landscape) Then
+                If (m_Drawing.Width > m_Drawing.Height) And (cPrinterInfo.GetPaperOrientation(m_sPrinterName) = CorelHelper.CPrinterInfo.PageOrientation.Landscape) Then
                     ' Width > Height
                     ' Landscape
                     oPlotObject.PlotRotation = ac0degrees
