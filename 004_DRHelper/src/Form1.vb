@@ -117,7 +117,9 @@ Friend Class CPrinterInfo
 
 
     Public Function GetDefaultPrinterName () As String
-        ' A fresh PrintDocument's PrinterSettings names the current Windows default printer.
+        ' A fresh PrintDocument's PrinterSettings names the current Windows default printer. Mono
+        ' keeps the default it read first; listing the installed printers reads it anew.
+        Dim nInstalled As Integer = System.Drawing.Printing.PrinterSettings.InstalledPrinters.Count
         Dim newDoc As New System.Drawing.Printing.PrintDocument
         Return newDoc.PrinterSettings.PrinterName
     End Function
