@@ -173,7 +173,7 @@ Class CPSProcessor
                                 End If
                             Else
                                 SpannedMsgToLog(" ProcessPSFile(): try call PrintGSFile()")
-                                bRes = PrintFileGS(sPSFile)
+                                bRes = PrintFileGS(sPSFile, i)
                                 If bRes Then
                                     SpannedMsgToLog(" PrintGSFile() succeed")
                                 Else
@@ -200,9 +200,9 @@ Class CPSProcessor
     End Function
 
     ''' <summary>
-    ''' Ghostscript writes to a unique name derived from the output path, and the file is moved into
-    ''' place only when GSConvertFile returns 0. A failed conversion therefore never writes to the
-    ''' output path itself.
+    ''' Ghostscript writes to a unique name derived from the output path (the output path itself
+    ''' when no such file exists), and the file is moved into place only when GSConvertFile returns
+    ''' 0. A failed conversion removes that file, so it leaves none at the output path.
     ''' </summary>
     Public Function ConvertPSFile(ByRef sPSFile As String) As Boolean
         Dim bRes As Boolean = False
@@ -216,13 +216,14 @@ Class CPSProcessor
         Else
             bRes = False
             ErrorMsgToLog(" ConvertPSFile(): GSConvertFile() failed!")
+            RemoveFile(strTempFile)
         End If
 
         Return bRes
 
     End Function
 
-    Private Function PrintFileGS(ByRef sPSFile As String) As Boolean
+    Private Function PrintFileGS(ByRef sPSFile As String, Optional ByVal nOnlyItem As Integer = -1) As Boolean
         Dim nPageTo As Integer, bRes As Boolean = False
         Dim nPageFrom As Integer
         Dim nItemsQuantity As Integer = m_PagesRange.GetItemsQuantity
@@ -232,6 +233,7 @@ Class CPSProcessor
             Dim nMaxPage As Integer = 99999
 
             For i As Integer = 0 To nItemsQuantity - 1
+                If nOnlyItem >= 0 And i <> nOnlyItem Then Continue For
                 ' Negative first pages are raised to 0, for example -2 becomes 0. The last page is
                 ' passed as given, including -1.
                 nPageFrom = CMath.Maximum(0, m_PagesRange.GeItem(i).m_nFirst)
