@@ -85,6 +85,29 @@ Public Class Form1
 
 #Region "Web Browser Events"
 
+    ''' <summary>
+    ''' The page is loaded: the printer becomes the default (the old one is restored by
+    ''' OnPrintingDone), and the first copy is printed. The browser's print-template teardown
+    ''' event calls OnPrintingDone when each printout is done.
+    ''' </summary>
+    Private Sub OnURLIsLoaded(ByVal sender As Object, ByVal e As WebBrowserDocumentCompletedEventArgs)
+        m_Helper.SpannedMsgToLog(" OnURLIsLoaded() entry point.")
+        Try
+            m_sOldDefaultPrinterName = m_pi.GetDefaultPrinterName()
+            If Not m_pi.SetDefaultPrinter(m_Helper.m_sPrinterName) Then
+                m_Helper.ErrorMsgToLog(" OnURLIsLoaded(): unable to make '" & m_Helper.m_sPrinterName & "' the default printer!")
+                m_Helper.CloseHelperApp(False)
+            End If
+            Dim oEvents As DWebBrowserEvents2_Event = CType(m_WebBrowserForPrinting.ActiveXInstance, DWebBrowserEvents2_Event)
+            AddHandler oEvents.PrintTemplateTeardown, AddressOf OnPrintingDone
+            m_WebBrowserForPrinting.Print()
+        Catch ex As Exception
+            m_Helper.ErrorMsgToLog(" OnURLIsLoaded() failed. Exception message: '" & ex.Message & "'")
+            m_pi.SetDefaultPrinter(m_sOldDefaultPrinterName)
+            m_Helper.CloseHelperApp(False)
+        End Try
+    End Sub
+
     Private Sub Form1_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
         If (Not m_Helper.WBHelperLoadCMD()) Then
             m_Helper.CloseHelperApp(False)
