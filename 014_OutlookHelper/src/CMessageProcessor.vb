@@ -339,7 +339,7 @@ Friend Class CMessageProcessor
         'get document access
         Try
             ' If loading produced no COM object, nothing is printed and the result stays False.
-            If System.Runtime.InteropServices.Marshal.IsComObject(oDoc) Then
+            If IsComObject(oDoc) Then
                 'document loaded
                 SpannedMsgToLog("PrintMessageFile(): Document is loaded: '" & sMsgFile & "'.")
                 'document print
@@ -362,7 +362,7 @@ Friend Class CMessageProcessor
             ' The close runs even when printing failed. A failure here is only logged, and Outlook
             ' is still released below.
             oDoc.Close(olDiscard)
-            System.Runtime.InteropServices.Marshal.FinalReleaseComObject(oDoc)
+            FinalReleaseComObject(oDoc)
         Catch ex As Exception
             'report the error and continue downloading
             ErrorMsgToLog("PrintMessageFile(): Outlook message closing failed! Exception message: '" & ex.Message & "'.")
@@ -514,7 +514,7 @@ Friend Class CMessageProcessor
             ' Every inbox item is closed without saving changes and released, including items
             ' skipped by the unread filter.
             item.Close(olDiscard) '(1) - olDiscard - message document discarded
-            System.Runtime.InteropServices.Marshal.FinalReleaseComObject(item)
+            FinalReleaseComObject(item)
 
             ' bRetVal stays True after the first saved item, so sOLDocFile is what shows whether
             ' this item was saved.

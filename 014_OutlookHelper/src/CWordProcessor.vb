@@ -398,7 +398,7 @@ Partial Friend Class CWordProcessor : Inherits CCommon
                         ' Closed without saving because SaveAs already wrote it. The COM reference
                         ' is released so objDoc can take the newly opened document.
                         objDoc.Close(wdDoNotSaveChanges)
-                        Runtime.InteropServices.Marshal.FinalReleaseComObject(objDoc)
+                        FinalReleaseComObject(objDoc)
                         objDoc = Nothing
 
                         If Not Me.OpenWordFile(objApp, sSaveAsFileName, Me.m_sPassword, objDoc, bOpenWithRepairing) Then
@@ -416,7 +416,7 @@ Partial Friend Class CWordProcessor : Inherits CCommon
                         End Try
 
                         objDoc.Close(wdDoNotSaveChanges)
-                        Runtime.InteropServices.Marshal.FinalReleaseComObject(objDoc)
+                        FinalReleaseComObject(objDoc)
                         objDoc = Nothing
 
                         ' The reopen is tried first with the opposite repair flag and then with
@@ -505,7 +505,7 @@ CleanDoc:
             If Not IsNothing(objDoc) Then
                 objDoc.Saved = True
                 objDoc.Close(wdDoNotSaveChanges)
-                Runtime.InteropServices.Marshal.FinalReleaseComObject(objDoc)
+                FinalReleaseComObject(objDoc)
                 objDoc = Nothing
             End If
         Catch ex As Exception
