@@ -484,7 +484,7 @@ Partial Class CXLSProcessor
                     ' The start is clamped to at least 1. A negative or too large end is taken
                     ' as 32767, so an open-ended range exports to the last page. Range 3 with
                     ' end -1 becomes 3-32767.
-                    nStart = CInt(OOHelper.CMath.Maximum(1, m_PagesRange.GeItem(nRngCounter).m_nFirst))
+                    nStart = CInt(CMath.Maximum(1, m_PagesRange.GeItem(nRngCounter).m_nFirst))
                     nEnd = m_PagesRange.GeItem(nRngCounter).m_nLast
                     If nStart > nMaxPageNumber Then
                         SpannedMsgToLog(" ConvertExcelFile(): Pages range '" + CStr(nStart) + "-" + CStr(nEnd) + "' is out of the document!")

@@ -264,7 +264,7 @@ Class CPDFProcessor : Inherits CCommon
                         For nRangeIndex = 0 To nTotalQuantityOfPages - 1 Step 1
                             ' Ranges are 1-based; range 3-5 becomes pages 2..4, and a first page
                             ' below 1 is clamped to page 1.
-                            nFromPage = OOHelper.CMath.Maximum(1, m_PagesRange.GeItem(nRangeIndex).m_nFirst) - 1 '0-based page numbers
+                            nFromPage = CMath.Maximum(1, m_PagesRange.GeItem(nRangeIndex).m_nFirst) - 1 '0-based page numbers
                             nToPage = m_PagesRange.GeItem(nRangeIndex).m_nLast - 1
 
                             ' Exit For leaves the whole range loop, so later ranges in this copy
@@ -292,7 +292,7 @@ Class CPDFProcessor : Inherits CCommon
                     ' before the next range. Range 1-2 with 2 copies gives pages 1, 2, 1, 2 as
                     ' four jobs.
                     For nRangeIndex = 0 To nTotalQuantityOfPages - 1 Step 1
-                        nFromPage = OOHelper.CMath.Maximum(1, m_PagesRange.GeItem(nRangeIndex).m_nFirst) - 1 '0-based page numbers
+                        nFromPage = CMath.Maximum(1, m_PagesRange.GeItem(nRangeIndex).m_nFirst) - 1 '0-based page numbers
                         nToPage = m_PagesRange.GeItem(nRangeIndex).m_nLast - 1
 
                         If (nFromPage >= nPageCount) Then
