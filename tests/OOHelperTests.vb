@@ -30,6 +30,20 @@ Public Class OOHelperTests
         Assert.Contains("2 pages", File.ReadAllText(sOut))
     End Sub
 
+    <Fact>
+    Public Sub ConvertKeepsAnExistingOutputUnlessOverwriteIsOn()
+        Dim sDir As String = TestSupport.NewFolder()
+        Dim sDoc As String = TestSupport.WriteFile(sDir, "doc.odt", "one" & vbLf)
+        Dim sOut As String = TestSupport.WriteFile(sDir, "exist.pdf", "mine")
+        Dim oRun As HelperRun = TestSupport.Run(sDir, Part, Exe, {"convert", sDoc, "pdf", sOut, "0", Path.Combine(sDir, "log.html")})
+        Assert.Equal(1, oRun.ExitCode)
+        Assert.Contains("SaveAsPDF() failed!", oRun.Log)
+        Assert.Equal("mine", File.ReadAllText(sOut))
+        oRun = TestSupport.Run(sDir, Part, Exe, {"convert", sDoc, "pdf", sOut, "1", Path.Combine(sDir, "log.html")})
+        Assert.Equal(0, oRun.ExitCode)
+        Assert.StartsWith("writer_pdf_Export of ", File.ReadAllText(sOut))
+    End Sub
+
     <Theory>
     <InlineData("print", "x.odt", "P")>
     <InlineData("scan", "x.odt", "P", "1", "1", "all", "no")>

@@ -105,7 +105,7 @@ Class COOProcessor
 
         Try
             aValue(0) = MakePropertyValue("FilterName", sExporter, oSM)
-            aValue(1) = MakePropertyValue("Overwrite", True, oSM)
+            aValue(1) = MakePropertyValue("Overwrite", m_bOwervriteExistingFile, oSM)
 
             SpannedMsgToLog("SaveAsPDF(): attempt to save file as '" & oUri.AbsoluteUri & "'")
             ' storeToURL writes a copy and leaves the loaded document as it was.
