@@ -88,6 +88,28 @@ Public Class XLSHelperTests
     End Sub
 
     <Fact>
+    Public Sub ConvertWithoutOverwriteKeepsAnExistingOutputAndUsesAUniqueName()
+        Dim sDir As String = TestSupport.NewFolder()
+        Dim sBook As String = TestSupport.WriteFile(sDir, "book.xlsx", Book)
+        Dim sOutDir As String = Path.Combine(sDir, "out")
+        Directory.CreateDirectory(sOutDir)
+        TestSupport.WriteFile(sOutDir, "book.pdf", "mine")
+        Dim oRun As HelperRun = Run(sDir, sBook, "-verb", "convert", "-outfile", Path.Combine(sOutDir, "*"))
+        Assert.Equal(0, oRun.ExitCode)
+        Assert.Equal("mine", File.ReadAllText(Path.Combine(sOutDir, "book.pdf")))
+        Assert.StartsWith("PDF of " & sBook, File.ReadAllText(Path.Combine(sOutDir, "book (1).pdf")))
+    End Sub
+
+    <Fact>
+    Public Sub ConvertWithoutOutfileWritesBesideTheSource()
+        Dim sDir As String = TestSupport.NewFolder()
+        Dim sBook As String = TestSupport.WriteFile(sDir, "book.xlsx", Book)
+        Dim oRun As HelperRun = Run(sDir, sBook, "-verb", "convert", "-outfmt", "xps")
+        Assert.Equal(0, oRun.ExitCode)
+        Assert.StartsWith("XPS of " & sBook, File.ReadAllText(Path.Combine(sDir, "book.xps")))
+    End Sub
+
+    <Fact>
     Public Sub ConvertToXlsxSavesTheWholeWorkbook()
         Dim sDir As String = TestSupport.NewFolder()
         Dim sOut As String = Path.Combine(sDir, "copy.xlsx")

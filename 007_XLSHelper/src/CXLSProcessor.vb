@@ -158,7 +158,7 @@ Partial Class CXLSProcessor
         '@ "-outfile": path of converted PDF or XPS file; if omitted, the path to source file is used as path to converted file;
         '@ if last simvol of file path is "*" - file name will be equal to source file name onle with another extension 
         '============================================================
-        m_sOutputFilePath = parser.GetFeatureValue("-outfile", "")
+        m_sOutputFilePath = parser.GetFeatureValue("-outfile", CombinePath(GetFileDirectory(m_sSRCFile), "*"))
         '============================================================
         '@ Type of feature: converting feature
         '@ "-overwrite": 0 or 1 - is 1 - then owerwrite existing file 
@@ -549,8 +549,9 @@ Partial Class CXLSProcessor
         If m_bOwervriteExistingFile Then
             RemoveFile(sConvertedFile)
         End If
-        ' The export is written under a separate unique name and moved to the final path only
-        ' after the export call returns. The result then becomes the move's result.
+        ' The export is written under a separate unique name. With overwrite on it is moved to the
+        ' final path after the export call returns, and the result becomes the move's result;
+        ' with overwrite off it stays under the unique name, so an existing file is kept.
         Dim sConvFileNewName As String = CreateUnicueFileName(sConvertedFile, True)
         Try
             SpannedMsgToLog(" ExportExcelFile(): attempt to read ActivePrinter value")
@@ -582,7 +583,7 @@ Partial Class CXLSProcessor
 
         If bSuccess Then
             SpannedMsgToLog("  ExportExcelFile(): Document is exported to '" + sConvFileNewName + "'.")
-            bSuccess = MoveFile(sConvFileNewName, sConvertedFile)
+            If m_bOwervriteExistingFile Then bSuccess = MoveFile(sConvFileNewName, sConvertedFile)
         Else
             SpannedMsgToLog("  ExportExcelFile(): Document export attempt failed!'")
         End If
