@@ -272,7 +272,7 @@ Class CPDFProcessor : Inherits CCommon
                             If (nFromPage >= nPageCount) Then
                                 SpannedMsgToLog(" PrintPDFFile(): Pages range '" & nFromPage & "-" & nToPage & "' is out of the document!")
                                 Exit For '/leave the loop for particular range
-                            End If '///' If (nFromPage > nPageCount) Then
+                            End If '///' If (nFromPage >= nPageCount) Then
 
                             ' A last page of 0 or less, or past the end, means print through the
                             ' last page.
@@ -298,7 +298,7 @@ Class CPDFProcessor : Inherits CCommon
                         If (nFromPage >= nPageCount) Then
                             SpannedMsgToLog(" PrintPDFFile(): Pages range '" & nFromPage & "-" & nToPage & "' is out of the document!")
                             Exit For '/leave the loop for particular range
-                        End If '///' If (nFromPage > nPageCount) Then
+                        End If '///' If (nFromPage >= nPageCount) Then
 
                         If (nToPage < 0 Or nToPage > nPageCount - 1) Then _
                             nToPage = (nPageCount - 1) '/all document
