@@ -8,7 +8,7 @@ Public Class AcrobatHelperTests
     ''' </summary>
     Private Shared Function Print(ByVal sDir As String, ByVal sCopies As String, ByVal sCollate As String, ByVal sImage As String, ByVal sCenter As String, ByVal sRotate As String, ByVal sTray As String, ByVal sPages As String) As HelperRun
         Dim sPdf As String = TestSupport.WritePdf(sDir, "doc.pdf", 5)
-        Return TestSupport.Run(sDir, Part, Exe, {"print", sPdf, TestSupport.Printer2, sCopies, sCollate, sImage, "600", "2", sCenter, sRotate, sTray, sPages, Path.Combine(sDir, "log.html")})
+        Return TestSupport.Run(sDir, Part, Exe, {"print", sPdf, TestSupport.Printer2, sCopies, sCollate, sImage, "600", "3", sCenter, sRotate, sTray, sPages, Path.Combine(sDir, "log.html")})
     End Function
 
     Private Shared Function PrintLine(ByVal sPages As String, ByVal nCopies As Integer, ByVal sImage As String, ByVal sFlags As String, ByVal bRotate As Boolean) As String

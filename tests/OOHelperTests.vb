@@ -44,6 +44,27 @@ Public Class OOHelperTests
         Assert.StartsWith("writer_pdf_Export of ", File.ReadAllText(sOut))
     End Sub
 
+    <Fact>
+    Public Sub AFileWithoutExtensionPrintsWithALogInTheCurrentFolder()
+        Dim sDir As String = TestSupport.NewFolder()
+        Dim sDoc As String = TestSupport.WriteFile(sDir, "doc", "one" & vbLf)
+        Dim oRun As HelperRun = TestSupport.Run(sDir, Part, Exe, {"print", sDoc, TestSupport.Printer1, "1", "0", "all", "log.html"})
+        Assert.Equal(0, oRun.ExitCode)
+        Assert.Single(oRun.Calls("Print"))
+        Assert.Contains("CloseHelperApp( 'success' )", oRun.Log)
+    End Sub
+
+    <Fact>
+    Public Sub ARelativeOutputPathFailsAndTheOfficeIsReleased()
+        Dim sDir As String = TestSupport.NewFolder()
+        Dim sDoc As String = TestSupport.WriteFile(sDir, "doc.odt", "one" & vbLf)
+        Dim oRun As HelperRun = TestSupport.Run(sDir, Part, Exe, {"convert", sDoc, "pdf", "out.pdf", "1", Path.Combine(sDir, "log.html")})
+        Assert.Equal(1, oRun.ExitCode)
+        Assert.Contains("SaveAsPDF() failed!", oRun.Log)
+        Assert.Single(oRun.Calls("Close"))
+        Assert.Single(oRun.Calls("terminate"))
+    End Sub
+
     <Theory>
     <InlineData("print", "x.odt", "P")>
     <InlineData("scan", "x.odt", "P", "1", "1", "all", "no")>
@@ -79,6 +100,7 @@ Public Class SharedClassesTests
         Assert.Equal("4..10", Ranges2(New CRange(4, -1).IntersectionWith(New CRange(1, 10))))
         Assert.Equal("4..8", Ranges2(New CRange(4, -3).IntersectionWith(New CRange(1, 10))))
         Assert.Null(New CRange(6, 9).IntersectionWith(New CRange(1, 5)))
+        Assert.Equal("4..8", Ranges2(New CRange(4, 8).IntersectionWith(New CRange(1, -1))))
     End Sub
 
     Private Shared Function Ranges2(ByVal r As CRange) As String

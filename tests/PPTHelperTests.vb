@@ -22,6 +22,7 @@ Public Class PPTHelper002Tests
                       "PrintOut" & vbTab & "Printer=" & TestSupport.Printer2 & vbTab & "Slides=5-5" & sTail}, oRun.Calls("PrintOut"))
         Assert.Contains("ProcessedPages=6", oRun.Log)
         Assert.Single(oRun.Calls("Quit"))
+        Assert.Equal("3", Field(oRun.Calls("Open")(0), "AutomationSecurity"))
     End Sub
 
     <Fact>
@@ -70,6 +71,16 @@ Public Class PPTHelper002Tests
         Assert.StartsWith("XPS of ", File.ReadAllText(Path.Combine(sDir, "out (1).pdf")))
     End Sub
 
+    <Fact>
+    Public Sub WithOverwriteOnlyTheFirstRangeReplacesTheFile()
+        Dim sDir As String = TestSupport.NewFolder()
+        Dim sOut As String = TestSupport.WriteFile(sDir, "out.pdf", "old")
+        Dim oRun As HelperRun = TestSupport.Run(sDir, Part, Exe, {"convert", Deck(sDir, 3), "pdf", "1,3", sOut, "1", "no"})
+        Assert.Equal(0, oRun.ExitCode)
+        Assert.Contains("slides 1-1", File.ReadAllText(sOut))
+        Assert.Contains("slides 3-3", File.ReadAllText(Path.Combine(sDir, "out (1).pdf")))
+    End Sub
+
     <Theory>
     <InlineData()>
     <InlineData("print", "x.pptx", "P", "1", "1", "all")>
@@ -102,6 +113,7 @@ Public Class PPTHelper009Tests
         Assert.Equal(0, oRun.ExitCode)
         Assert.Equal({"PrintOut" & vbTab & "Printer=" & TestSupport.Printer2 & vbTab & "Slides=2-3" & vbTab & "Copies=3" & vbTab & "Collate=False" & vbTab & "OutputType=" & sOutputType}, oRun.Calls("PrintOut"))
         Assert.Contains("ProcessedPages=6", oRun.Log)
+        Assert.EndsWith("AutomationSecurity=3", oRun.Calls("Open")(0))
     End Sub
 
     <Fact>
@@ -134,6 +146,26 @@ Public Class PPTHelper009Tests
         Assert.Contains("slides 2-3", File.ReadAllText(sOut))
         Assert.Contains("slides 4-5", File.ReadAllText(Path.Combine(sDir, "out (1).pdf")))
         Assert.Contains("ProcessedPages=4", oRun.Log)
+    End Sub
+
+    <Fact>
+    Public Sub WithOverwriteOnlyTheFirstRangeReplacesTheFile()
+        Dim sDir As String = TestSupport.NewFolder()
+        Dim sOut As String = TestSupport.WriteFile(sDir, "out.pdf", "old")
+        Dim oRun As HelperRun = Run(sDir, 3, "-verb", "convert", "-prange", "1,3", "-outfmt", "pdf", "-outfile", sOut, "-overwrite", "1")
+        Assert.Equal(0, oRun.ExitCode)
+        Assert.Contains("slides 1-1", File.ReadAllText(sOut))
+        Assert.Contains("slides 3-3", File.ReadAllText(Path.Combine(sDir, "out (1).pdf")))
+    End Sub
+
+    <Fact>
+    Public Sub AnOverLongPathIsOpenedFromACopyThatIsRemovedAfterwards()
+        Dim sDir As String = Directory.CreateDirectory(Path.Combine(TestSupport.NewFolder(), New String("d"c, 200))).FullName
+        Dim oRun As HelperRun = Run(sDir, 2, "-verb", "getinfo")
+        Assert.Equal(0, oRun.ExitCode)
+        Dim sOpened As String = oRun.Calls("Open")(0).Split(ControlChars.Tab)(1).Substring("File=".Length)
+        Assert.False(sOpened.StartsWith(sDir))
+        Assert.False(Directory.Exists(Path.GetDirectoryName(sOpened)))
     End Sub
 
     <Fact>

@@ -100,10 +100,11 @@ Class COOProcessor
     Public Function SaveAsPDF(ByRef oSM As Object, ByRef oDoc As Object, ByRef sExporter As String) As Boolean
         Dim bResult As Boolean = False
 
-        Dim oUri As New Uri(m_sOutputFilePath)
+        Dim oUri As Uri
         Dim aValue(0 To 1) As Object
 
         Try
+            oUri = New Uri(m_sOutputFilePath)
             aValue(0) = MakePropertyValue("FilterName", sExporter, oSM)
             aValue(1) = MakePropertyValue("Overwrite", m_bOwervriteExistingFile, oSM)
 
@@ -168,13 +169,13 @@ Class COOProcessor
 
         'Preparing printer
         Try
-            Dim aPrinterName(0 To 1) As Object
+            Dim aPrinterName(0 To 0) As Object
             aPrinterName(0) = MakePropertyValue("Name", m_sPrinterName, oSM)
             ' The printer is set on the document before Print so the job goes to that printer.
             oDoc.setPrinter(aPrinterName)
 
             'Printing file
-            Dim aPrintOptions(0 To 4) As Object
+            Dim aPrintOptions(0 To 3) As Object
             ' Wait makes Print block until the job is handed off, so ReleaseCOMServer does not
             ' close the document mid-print.
             aPrintOptions(0) = MakePropertyValue("Wait", True, oSM)

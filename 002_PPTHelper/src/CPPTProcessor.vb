@@ -123,7 +123,7 @@ Class CPPTProcessor
             If Me.GetCOMServerCreationStatus() = CCommon.iCOMServerCreationStatus.nCreateObject Then
                 PPT.DisplayAlerts = ppAlertsNone
                 PPT.FeatureInstall = 0
-                PPT.AutomationSecurity = 1
+                PPT.AutomationSecurity = 3
                 PPT.WindowState = ppWindowMinimized
             End If
         Catch ex As Exception
@@ -337,9 +337,9 @@ Class CPPTProcessor
             nOutputFileType = nDefXPSType
         End If
 
-        ' Every range targets the same m_sOutputFilePath. It goes through CreateUnicueFileName
-        ' only when overwriting is off.
-        If m_bOwervriteExistingFile = False Then
+        ' Every range targets the same m_sOutputFilePath. Only the first range exported may
+        ' overwrite it: later ranges, and all with overwriting off, go through CreateUnicueFileName.
+        If m_bOwervriteExistingFile = False Or m_ProcessedPagesCounter > 0 Then
             sOutputFilePath = Me.CreateUnicueFileName(sOutputFilePath)
         End If
 

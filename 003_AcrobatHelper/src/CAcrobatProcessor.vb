@@ -6,13 +6,13 @@ Imports Microsoft.VisualBasic.FileIO.FileSystem
 Class CAcrobatProcessor
     Inherits CCommon
     Public Enum PagesHandling 'Unattended Printing
-        none = 1
-        fit = 2
-        shrink = 3
+        none = 0
+        fit = 1
+        shrink = 2
         tileLarge = 4
-        tileAll = 5
-        nUp = 6
-        booklet = 7
+        tileAll = 3
+        nUp = 5
+        booklet = 6
     End Enum
     Public m_sPrinterName As String
     Public m_nCopiesToPrint As Integer = 0
@@ -55,7 +55,7 @@ Class CAcrobatProcessor
             m_bCollatePrintedCopies = Convert.ToBoolean(Convert.ToInt32(nArguments.GetValue(5))) ' Collate
             m_bPrintAsImage = Convert.ToBoolean(Convert.ToInt32(nArguments.GetValue(6))) ' Print as image
             m_nBitmapDPI = Convert.ToInt32(nArguments.GetValue(7)) ' DPI
-            m_nPagesHandling = CInt(Convert.ToInt32(nArguments.GetValue(8))) ' Pages handling ( 1 - none,  2 - fit,  3 - shrink,   4 - tileLarge,  5 - tileAll,  6 - nUp,  7 - booklet )
+            m_nPagesHandling = Choose(Convert.ToInt32(nArguments.GetValue(8)), PagesHandling.none, PagesHandling.fit, PagesHandling.shrink, PagesHandling.tileLarge, PagesHandling.tileAll, PagesHandling.nUp, PagesHandling.booklet) ' Pages handling ( 1 - none,  2 - fit,  3 - shrink,   4 - tileLarge,  5 - tileAll,  6 - nUp,  7 - booklet )
             m_bCenterPages = Convert.ToBoolean(Convert.ToInt32(nArguments.GetValue(9))) ' Center pages
             m_bAutorotatePages = Convert.ToBoolean(Convert.ToInt32(nArguments.GetValue(10))) ' Autorotate pages
             m_bChooseTrayBySize = Convert.ToBoolean(Convert.ToInt32(nArguments.GetValue(11))) ' Choose tray by PDF pages size

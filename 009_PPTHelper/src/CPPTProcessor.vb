@@ -162,8 +162,8 @@ Partial Class CPPTProcessor : Inherits CCommon
                 objApplication.FeatureInstall = 0
                 objApplication.AutomationSecurity = 3
                 objApplication.DisplayDocumentInformationPanel = False
-                ' The value left in effect for the open is 1.
-                objApplication.AutomationSecurity = 1
+                ' The value left in effect for the open is 3, so no macro of the file runs.
+                objApplication.AutomationSecurity = 3
                 HideMainWindow(objApplication)
             End If
         Catch e As Exception

@@ -82,7 +82,7 @@ Partial Class CPPTProcessor
 
     ''' <summary>
     ''' Exports the slides of ppPageRanges to m_sOutputFilePath in m_sOutputFMT (pdf, pdf/a or
-    ''' xps), under a unique name unless overwriting is on.
+    ''' xps), under a unique name unless overwriting is on and no earlier range was exported.
     ''' </summary>
     Private Function ExportPPTFile(ByRef itfPresentation As Object, ByRef ppPageRanges As Object) As Boolean
         ExportPPTFile = False
@@ -101,9 +101,9 @@ Partial Class CPPTProcessor
                 nOutputFileType = ppFixedFormatTypeXPS
         End Select
 
-        ' Every range targets the same m_sOutputFilePath; it goes through CreateUnicueFileName only
-        ' when overwriting is off.
-        If Not m_bOwervriteExistingFile Then
+        ' Every range targets the same m_sOutputFilePath; only the first range exported may
+        ' overwrite it, later ranges and all with overwriting off go through CreateUnicueFileName.
+        If Not m_bOwervriteExistingFile Or m_ProcessedPagesCounter > 0 Then
             sOutputFilePath = CreateUnicueFileName(sOutputFilePath)
         End If
 

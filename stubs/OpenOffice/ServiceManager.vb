@@ -24,11 +24,13 @@ Public Class PropertyValue
     Public Value As Object
 
     ''' <summary>
-    ''' The value of the named property in a property list (entries may be Nothing), or Nothing.
+    ''' The value of the named property in a property list, or Nothing. An empty entry is refused:
+    ''' it is no PropertyValue.
     ''' </summary>
     Public Shared Function Find(ByVal aProps As Object(), ByVal sName As String) As Object
+        If Array.IndexOf(aProps, Nothing) >= 0 Then Throw New COMException("An entry of the property list is empty.")
         For Each oProp As PropertyValue In aProps
-            If Not IsNothing(oProp) AndAlso oProp.Name = sName Then Return oProp.Value
+            If oProp.Name = sName Then Return oProp.Value
         Next
         Return Nothing
     End Function

@@ -17,7 +17,7 @@ Public Class Application
     Public Visible As Integer = 0
     Public Caption As String = "PowerPoint stand-in"
     Public ReadOnly Version As String = "16.0"
-    Public ReadOnly Presentations As New Presentations
+    Public ReadOnly Presentations As New Presentations(Me)
 
     Public Sub Quit()
         Journal.Record("Quit")
@@ -25,10 +25,16 @@ Public Class Application
 End Class
 
 Public Class Presentations
+    Private ReadOnly m_oApplication As Application
+
+    Friend Sub New(ByVal oApplication As Application)
+        Me.m_oApplication = oApplication
+    End Sub
+
     Public Function Open(ByVal FileName As String, Optional ByVal [ReadOnly] As Integer = 0, Optional ByVal Untitled As Integer = 0, Optional ByVal WithWindow As Integer = -1) As Presentation
         If Not File.Exists(FileName) Then Throw New COMException("PowerPoint could not open the file '" & FileName & "'.")
         Dim oPresentation As New Presentation(FileName)
-        Journal.Record("Open", "File=" & FileName, "Slides=" & oPresentation.Slides.Count, "ReadOnly=" & [ReadOnly], "WithWindow=" & WithWindow)
+        Journal.Record("Open", "File=" & FileName, "Slides=" & oPresentation.Slides.Count, "ReadOnly=" & [ReadOnly], "WithWindow=" & WithWindow, "AutomationSecurity=" & Me.m_oApplication.AutomationSecurity)
         Return oPresentation
     End Function
 End Class
