@@ -24,6 +24,15 @@ Public Class DRHelperTests
         Assert.Equal(TestSupport.Printer1, DefaultPrinter())
     End Sub
 
+    <Fact>
+    Public Sub AFileThatFailsToOpenStillPutsTheOldDefaultBack()
+        Dim sDir As String = TestSupport.NewFolder()
+        Dim oRun As HelperRun = TestSupport.Run(sDir, Part, Exe, {"print", Path.Combine(sDir, "none.dwf"), TestSupport.Printer2, "1", Path.Combine(sDir, "log.html")})
+        Assert.Equal(1, oRun.ExitCode)
+        Assert.Contains("PrintDWFFile() failed.", oRun.Log)
+        Assert.Equal(TestSupport.Printer1, DefaultPrinter())
+    End Sub
+
     <Theory>
     <InlineData("print", TestSupport.Printer2, "0", 5)>
     <InlineData("print", TestSupport.Printer2, "1", 4)>

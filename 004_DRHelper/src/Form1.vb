@@ -41,12 +41,12 @@ Friend Class CPrinterInfo
     End Function
     <DllImport("winspool.drv", EntryPoint:="OpenPrinterA", CharSet:=CharSet.Ansi, ExactSpelling:=True, SetLastError:=True, CallingConvention:=CallingConvention.StdCall)> Private Shared Function OpenPrinter(ByVal pPrinterName As String, ByRef phPrinter As IntPtr, ByVal pDefault As IntPtr) As Boolean
     End Function
-    <DllImport("winspool.drv", EntryPoint:="ClosePrinter", ExactSpelling:=True, SetLastError:=True, CallingConvention:=CallingConvention.StdCall)> Private Shared Function ClosePrinter(ByVal hPrinter As Integer) As Boolean
+    <DllImport("winspool.drv", EntryPoint:="ClosePrinter", ExactSpelling:=True, SetLastError:=True, CallingConvention:=CallingConvention.StdCall)> Private Shared Function ClosePrinter(ByVal hPrinter As IntPtr) As Boolean
     End Function
     Private Function GetPrinterInfo(ByRef sPrinterName As String) As PRINTER_INFO_2
 
-        dim dwSize, hPrinter, dwReturn, dwNeeded As Integer
-        dim hPrinter_Info, dwBuffer As IntPtr
+        dim dwSize, dwReturn, dwNeeded As Integer
+        dim hPrinter, hPrinter_Info, dwBuffer As IntPtr
         dim ret_val as PRINTER_INFO_2
 
         ' An unknown or inaccessible printer raises a Win32Exception carrying the spooler's error
@@ -61,7 +61,10 @@ Friend Class CPrinterInfo
         hPrinter_Info = Marshal.AllocHGlobal(dwSize)
         dwReturn = GetPrinter(hPrinter, 2, hPrinter_Info, dwSize, dwNeeded)
         If dwReturn = 0 Then
-            Throw New Win32Exception(Marshal.GetLastWin32Error())
+            Dim nError As Integer = Marshal.GetLastWin32Error()
+            Marshal.FreeHGlobal(hPrinter_Info)
+            ClosePrinter(hPrinter)
+            Throw New Win32Exception(nError)
         End If
     
         ' This copy must happen before FreeHGlobal, because the string fields are read from
@@ -166,12 +169,12 @@ Public Class Form1
     End Function
 
     Public Function PrintDWFFile () As Boolean
-        Try
-            Dim pr As New CPrinterInfo()
+        Dim pr As New CPrinterInfo()
 
-            ' The previous default is captured before it is changed, so the restore below can put
-            ' it back.
-            Dim sOldDefaultPrinter As String = pr.GetDefaultPrinterName
+        ' The previous default is captured before it is changed, so the restore below can put
+        ' it back.
+        Dim sOldDefaultPrinter As String = pr.GetDefaultPrinterName
+        Try
 
             If pr.SetDefaultPrinter(m_Helper.m_sPrinterName) = False Then
                 m_Helper.SpannedMsgToLog(" PrintDWFFile(): unable to change default printer to '" & m_Helper.m_sPrinterName & "'")
@@ -196,14 +199,17 @@ Public Class Form1
 
             m_Helper.SpannedMsgToLog(" PrintDWFFile(): attempt to plot file")
         
-            ' show print dialog and print the file
-            ePrintViewer.SimplePrint(True, True)
+            ' show print dialog and print the file, once per copy
+            For i As Integer = 1 To m_Helper.m_nCopiesToPrint
+                ePrintViewer.SimplePrint(True, True)
+            Next
 
-            pr.SetDefaultPrinter(sOldDefaultPrinter)
             Return True
 
         Catch e As Exception
             m_Helper.SpannedMsgToLog(" PrintDWFFile() failed. Exception message: '" & e.Message & "'")
+        Finally
+            pr.SetDefaultPrinter(sOldDefaultPrinter)
         End Try
 
         Return False

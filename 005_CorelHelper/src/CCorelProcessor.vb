@@ -279,11 +279,11 @@ Class CCorelProcessor
                 Next
             End If
 
-            ' count quantity of all printed output pages
-            m_ProcessedPagesCounter = m_ProcessedPagesCounter + (cdrFile.Pages.Count * m_nCopiesToPrint)
             SpannedMsgToLog(" PrintCorelFile(): try call PrintOut()")
 
             cdrFile.PrintOut()
+            ' count quantity of all printed output pages
+            m_ProcessedPagesCounter = m_ProcessedPagesCounter + (cdrFile.Pages.Count * m_nCopiesToPrint)
 
 
             PrintCorelFile = True

@@ -23,15 +23,15 @@ Public Class CFileTools
         m_sHelperID = sHelperID
     End Sub
     ''' <summary>
-    ''' Returns the text from the last dot onward, dot included. Returns "" when there is no dot and
-    ''' Nothing for Nothing.
+    ''' Returns the text from the last dot onward, dot included. Returns "" when the file name has
+    ''' no dot (a dot in a folder name does not count) and Nothing for Nothing.
     ''' </summary>
     Public Function GetFileExt(ByRef sSrcPath As String) As String
         If IsNothing(sSrcPath) Then
             Return Nothing
         End If
         Dim nPos As Integer = sSrcPath.LastIndexOf(".")
-        If nPos < 0 Then
+        If nPos <= sSrcPath.LastIndexOf("") Then
             Return ""
         End If
         GetFileExt = sSrcPath.Substring(nPos)
@@ -207,8 +207,8 @@ Public Class CFileTools
     End Function
 
     Public Sub Clean()
-        ' Only GetHelperFolderPath sets the owner flag. A path given to SetHelperFolderPath is
-        ' left on disk.
+        ' Only a folder this instance created sets the owner flag. A path given to
+        ' SetHelperFolderPath is left on disk.
         If m_bHelperFolderOwner Then
             Try
                 If Directory.Exists(m_sHelperFolder) Then
@@ -242,14 +242,17 @@ Public Class CFileTools
         Return m_sHelperFolder
     End Function
     Public Sub SetHelperFolderPath(sPath As String)
-        ' Nothing or an empty string is ignored, and the earlier folder is kept.
+        ' Nothing or an empty string is ignored, and the earlier folder is kept. A folder this
+        ' instance created is removed first; the given one is not this instance's to remove.
         If IsNothing(sPath) Then
             Return
         End If
         If 0 = sPath.Length Then
             Return
         End If
+        Clean()
         m_sHelperFolder = sPath
+        m_bHelperFolderOwner = False
     End Sub
     ''' <summary>
     ''' Returns a boxed Boolean. Moves by copy-then-delete, not rename.
@@ -345,8 +348,9 @@ Public Class CFileTools
                 Return sFile
             End If
             If IsNothing(m_sHelperFolder) Then
-                ' A folder created here does not set the owner flag, so Clean leaves it in place.
+                ' A folder created here is this instance's, so Clean removes it.
                 m_sHelperFolder = GetProcessableFolder()
+                m_bHelperFolderOwner = True
             End If
             Dim destFileName As String = GetFileNameExt(sFile)
             Dim sDst As String = CreateUnicueFileName(CombinePath(m_sHelperFolder, destFileName))

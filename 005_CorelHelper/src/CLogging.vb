@@ -60,10 +60,10 @@ Public Class CLogging
             Return
         End If
         Dim sDir As String = GetFileDirectory(m_sLogFilePath)
-        If Not CreateFolder(sDir) Then
-            Return
-        End If
         Try
+            ' The folder is made here, not by CreateFolder, whose error would be logged back into
+            ' this method; "" is the current folder.
+            If sDir.Length <> 0 Then Directory.CreateDirectory(sDir)
             ' The file is opened in append mode and closed for each message. Write errors are
             ' swallowed so logging never stops the caller.
             Using w As StreamWriter = New StreamWriter(m_sLogFilePath, True, Encoding.UTF8)

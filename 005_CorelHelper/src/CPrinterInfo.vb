@@ -54,14 +54,14 @@ Friend Class CPrinterInfo
                                                                                    ByRef phPrinter As IntPtr,
                                                                                    ByVal pDefault As IntPtr) _
                                                                                      As Boolean
-    Private Declare Function ClosePrinter Lib "winspool.drv" (ByVal hPrinter As Int32) As Boolean
+    Private Declare Function ClosePrinter Lib "winspool.drv" (ByVal hPrinter As IntPtr) As Boolean
     Private m_PS As New PrinterSettings
 
     Public Declare Function winspool_SetDefaultPrinter Lib "winspool.drv" Alias "SetDefaultPrinterA" (ByVal pszPrinter As String) As Boolean
 
     Private Function GetPrinterInfo(ByRef sPrinterName As String) As PRINTER_INFO_2
         Dim pcbNeeded As Integer
-        Dim hPrinter As Integer
+        Dim hPrinter As IntPtr
         Dim pInfoBuf As IntPtr
         Dim tPI2 As PRINTER_INFO_2 = Nothing
         Dim nJobs As Integer
@@ -75,7 +75,10 @@ Friend Class CPrinterInfo
         pInfoBuf = Marshal.AllocHGlobal(pcbNeeded)
         nJobs = GetPrinter(hPrinter, 2, pInfoBuf, pcbNeeded, pcbNeeded)
         If (nJobs = 0) Then
-            Throw New Win32Exception(Marshal.GetLastWin32Error)
+            Dim nError As Integer = Marshal.GetLastWin32Error
+            Marshal.FreeHGlobal(pInfoBuf)
+            ClosePrinter(hPrinter)
+            Throw New Win32Exception(nError)
         End If
 
         ' PtrToStructure copies the strings into managed strings, so the buffer can be freed right

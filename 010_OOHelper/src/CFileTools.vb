@@ -9,7 +9,8 @@ Public Class CFileTools : Inherits CLogging
     Private m_sHelperFolder As String = Nothing
     Private m_sHelperID As String = Nothing 'identifier of this COO_Helper derrived class
     ''' <summary>
-    ''' Clean deletes m_sHelperFolder only while this is True; only GetHelperFolderPath sets it.
+    ''' Clean deletes m_sHelperFolder only while this is True; only a folder this instance created
+    ''' sets it.
     ''' </summary>
     Private m_bHelperFolderOwner As Boolean = False 'is Helper the owner of m_sHelperFolder
     ''' <summary>
@@ -21,13 +22,13 @@ Public Class CFileTools : Inherits CLogging
         Me.m_sHelperID = sHelperID
     End Sub
     ''' <summary>
-    ''' The result keeps the leading dot, e.g. "C:\in\doc.txt" gives ".txt"; no dot gives "" and
-    ''' Nothing gives Nothing.
+    ''' The result keeps the leading dot, e.g. "C:\in\doc.txt" gives ".txt"; no dot in the file name
+    ''' (one in a folder name does not count) gives "" and Nothing gives Nothing.
     ''' </summary>
     Function GetFileExt(ByRef sSrcPath As String) As String
         If IsNothing(sSrcPath) Then Return Nothing
         Dim nExtPos As Integer = sSrcPath.LastIndexOf(".")
-        If nExtPos < 0 Then Return ""                       'no extension
+        If nExtPos <= sSrcPath.LastIndexOfAny({"\"c, "/"c}) Then Return ""  'no extension
         Return sSrcPath.Substring(nExtPos)
     End Function
     ''' <summary>
@@ -230,10 +231,13 @@ Public Class CFileTools : Inherits CLogging
         Return Me.m_sHelperFolder
     End Function
     Public Sub SetHelperFolderPath(ByVal sPath As String)
-        ' Nothing or an empty string keeps the current folder; ownership is not changed.
+        ' Nothing or an empty string keeps the current folder. A folder this instance created is
+        ' removed first; the given one is not this instance's to remove.
         If IsNothing(sPath) Then Exit Sub
         If sPath.Length = 0 Then Exit Sub
+        Me.Clean()
         Me.m_sHelperFolder = sPath
+        Me.m_bHelperFolderOwner = False
     End Sub
 
     Function MoveFile(ByRef sSrc As String, ByRef sDst As String)
@@ -321,7 +325,7 @@ Public Class CFileTools : Inherits CLogging
             End If
 
             'Need to create the copy of file
-            If IsNothing(Me.m_sHelperFolder) Then Me.m_sHelperFolder = Me.GetProcessableFolder()
+            If IsNothing(Me.m_sHelperFolder) Then Me.m_sHelperFolder = Me.GetProcessableFolder() : Me.m_bHelperFolderOwner = True
             Dim sSrc As String = Me.GetFileNameExt(sFile)
             ' Only the file name is kept; the unique-name step truncates it to fit the length
             ' limit.

@@ -58,8 +58,10 @@ Public Class CLogging
         If (Me.m_sLogFilePath = "no") Or (Me.m_sLogFilePath = "*") Then Exit Sub
 
         Dim sLogFolder As String = Me.GetFileDirectory(Me.m_sLogFilePath)
-        If Not Me.CreateFolder(sLogFolder) Then Exit Sub
         Try
+            ' The folder is made here, not by CreateFolder, whose error would be logged back into
+            ' this method; "" is the current folder.
+            If sLogFolder.Length <> 0 Then Directory.CreateDirectory(sLogFolder)
             ' Open the file to which you want to append the values. If the file
             ' does not exist, then log sub will create it.
             Using w As StreamWriter = New StreamWriter(Me.m_sLogFilePath, True, System.Text.Encoding.UTF8)

@@ -24,7 +24,8 @@ Public Class CRange
     Public Function IntersectionWith(ByVal r2 As CRange) As CRange
         Dim rIntersection As New CRange
         rIntersection.m_nFirst = CMath.Maximum(r2.m_nFirst, Me.m_nFirst)
-        Dim nLast2 As Integer = r2.m_nLast : If nLast2 < 0 Then nLast2 = CRange.nLAST
+        ' An open end of r2 has no bound, so it stands as MAXVALUE.
+        Dim nLast2 As Integer = r2.m_nLast : If nLast2 < 0 Then nLast2 = CRange.MAXVALUE
         ' Ends below -1 count back from r2's end: -1 maps to r2's end, -3 to two before it, e.g.
         ' r2 ending at 10 gives 8.
         Dim nLast1 As Integer = Me.m_nLast : If nLast1 < 0 Then nLast1 = (nLast2 - (-1 - nLast1))
