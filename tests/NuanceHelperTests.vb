@@ -46,7 +46,7 @@ Public Class NuanceHelperTests
     Public Sub UncollatedCopiesSendOnePagePerJobRangeByRange()
         Dim oRun As HelperRun = Print("2", "0", "1-2,4")
         Assert.Equal(0, oRun.ExitCode)
-        Assert.Equal("0-0 1-1 0-0 1-1 3-3 3-3", Jobs(oRun))
+        Assert.Equal("0-0 0-0 1-1 1-1 3-3 3-3", Jobs(oRun))
         Assert.Contains("ProcessedPages=6", oRun.Log)
         Assert.Equal(TestSupport.Printer1, DefaultPrinter())
     End Sub
@@ -60,6 +60,15 @@ Public Class NuanceHelperTests
         Assert.Equal(0, oRun.ExitCode)
         Assert.Equal("1-1", Jobs(oRun))
         Assert.Contains("is out of the document!", oRun.Log)
+        Assert.Equal(TestSupport.Printer1, DefaultPrinter())
+    End Sub
+
+    <Fact>
+    Public Sub AFailedPrintStillRestoresTheDefault()
+        ' 3-2 ends before it starts, so the app refuses the job.
+        Dim oRun As HelperRun = Print("1", "1", "3-2")
+        Assert.Equal(1, oRun.ExitCode)
+        Assert.Contains("PrintPDFFile() failed.", oRun.Log)
         Assert.Equal(TestSupport.Printer1, DefaultPrinter())
     End Sub
 

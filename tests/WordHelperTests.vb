@@ -25,6 +25,8 @@ Public Class WordHelperTests
         Assert.Equal("2", Field(sPrint, "Copies"))
         Assert.Equal("True", Field(sPrint, "Collate"))
         Assert.Equal("8", Field(sPrint, "Printed"))
+        ' The paper's width and height (of a portrait sheet) reach their own parameters.
+        Assert.True(CInt(Field(sPrint, "PaperWidth")) < CInt(Field(sPrint, "PaperHeight")))
         ' Eight pages, two copies each.
         Assert.Contains("ProcessedPages=16", oRun.Log)
         Assert.Contains("CloseHelperApp( 'success' )", oRun.Log)

@@ -67,7 +67,8 @@ Public Class CRangesCollection
         Me.m_RangesList.Add(range)
     End Sub
     ''' <summary>
-    ''' Returns 0 when ch is absent; the caller reads 0 as "take the rest".
+    ''' Returns 0 when ch is absent; the caller reads 0 as "take the rest" unless ch is the first
+    ''' character.
     ''' </summary>
     Function GetSeparatorPosition(ByRef s As String, ByVal ch As Char) As Integer
         Dim sep As Integer = s.IndexOf(ch)
@@ -107,11 +108,11 @@ Public Class CRangesCollection
         While nPos < sRange.Length()
             Dim sRangeItem As String = sRange.Substring(nPos)
             nRangeLen = Me.GetSeparatorPosition(sRangeItem, ",")
-            If (nRangeLen = 0) Then nRangeLen = sRangeItem.Length()
+            If (nRangeLen = 0) And Not sRangeItem.StartsWith(",") Then nRangeLen = sRangeItem.Length()
             sRangeItem = sRangeItem.Substring(0, nRangeLen).ToLower()
             If sRangeItem = CRange.sALL Then
                 Me.Add(0, CRange.nLAST)
-            Else
+            ElseIf nRangeLen > 0 Then ' an empty item (",," or a leading ",") adds nothing
                 Dim nSepPos As Integer
                 ' Split at the first hyphen, so the end part may itself hold an expression:
                 ' "5-last-2" becomes 5 to -3.

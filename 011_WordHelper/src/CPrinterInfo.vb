@@ -41,7 +41,7 @@ Class CPrinterInfo
         ByVal pPrinterName As String, _
         ByRef phPrinter As IntPtr, _
         ByVal pDefault As IntPtr) As Boolean
-    Private Declare Function ClosePrinter Lib "winspool.drv" (ByVal hPrinter As Integer) As Boolean
+    Private Declare Function ClosePrinter Lib "winspool.drv" (ByVal hPrinter As IntPtr) As Boolean
     Public Declare Function winspool_SetDefaultPrinter Lib "winspool.drv" Alias "SetDefaultPrinterA" (ByVal pszPrinter As String) As Boolean
 #Region "Private Functions"
 
@@ -53,7 +53,7 @@ Class CPrinterInfo
 
         Dim pcbNeeded As Integer
         Dim ptrPrinters As IntPtr
-        Dim hPrinter As Integer
+        Dim hPrinter As IntPtr
         Dim result As Integer
         Dim ret As New PRINTER_INFO_2
 
@@ -68,7 +68,10 @@ Class CPrinterInfo
         result = GetPrinter(hPrinter, 2, ptrPrinters, pcbNeeded, pcbNeeded)
 
         If result = 0 Then
-            Throw New System.ComponentModel.Win32Exception(Marshal.GetLastWin32Error)
+            Dim nError As Integer = Marshal.GetLastWin32Error
+            Marshal.FreeHGlobal(ptrPrinters)
+            ClosePrinter(hPrinter)
+            Throw New System.ComponentModel.Win32Exception(nError)
         End If
 
         ' The strings point into the buffer, so they are copied out here, before the buffer is

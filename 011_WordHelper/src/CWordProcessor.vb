@@ -305,6 +305,7 @@ Class CWordProcessor
 
         If (OpenWordFile(WordApp, sProcessableDocument, m_sPassword, WordDoc, bOpenNoRepairDlgFlag) = False) Then
             ReleaseCOMServerObject()
+            RemoveFile(sProcessableDocument)
             Return False
         End If
 
@@ -477,12 +478,12 @@ Class CWordProcessor
                 Next i
 
 
-                SpannedMsgToLog(" PrintWordFile(): try call PrintOut( False, , " & nWDPrint & ", , , , , " & m_nCopiesToPrint & ", '" & sPages & "', , , " & m_bCollatePrintedCopies & ", , , 1, 1, " & twipsPaperWidth & ", " & twipsPaperHeight & " )")
+                SpannedMsgToLog(" PrintWordFile(): try call PrintOut( False, , " & nWDPrint & ", , , , , " & m_nCopiesToPrint & ", '" & sPages & "', , , " & m_bCollatePrintedCopies & ", , , , 1, 1, " & twipsPaperWidth & ", " & twipsPaperHeight & " )")
 
                 ' Background False makes Word print in the foreground, so the call returns only
                 ' after printing is handed off, before the document is closed. The paper width and
                 ' height go to PrintZoomPaperWidth/Height in twips, with a zoom of 1 by 1.
-                WordDoc.PrintOut(False, , nWDPrint, , , , , m_nCopiesToPrint, sPages, , , m_bCollatePrintedCopies, , , 1, 1, twipsPaperWidth, twipsPaperHeight)
+                WordDoc.PrintOut(False, , nWDPrint, , , , , m_nCopiesToPrint, sPages, , , m_bCollatePrintedCopies, , , , 1, 1, twipsPaperWidth, twipsPaperHeight)
                 retBoolVal = True
                 SpannedMsgToLog(" PrintWordFile(): PrintOut succeed")
             Else

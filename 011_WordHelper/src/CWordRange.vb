@@ -10,7 +10,7 @@ Class CWordRangesCollection
 
     Public Function GeItem(ByVal i As Integer) As CWordRange
 
-        If i < 0 Or i > GetItemsQuantity() Then
+        If i < 0 Or i >= GetItemsQuantity() Then
             Throw New ApplicationException()
         End If
 
@@ -29,8 +29,8 @@ Class CWordRangesCollection
     End Sub
 
     ''' <summary>
-    ''' Returns 0 both when ch is missing and when it is the first character. Add treats 0 as the
-    ''' rest of the text.
+    ''' Returns 0 both when ch is missing and when it is the first character. Add tells the two
+    ''' apart by the first character: missing means the rest of the text, first an empty part.
     ''' </summary>
     Public Function GetSeparatorPosition(ByRef s As String, ByVal ch As Char) As Integer
         Dim i As Integer = s.IndexOf(ch)
@@ -56,14 +56,14 @@ Class CWordRangesCollection
 
             sSinglePageInsert = sRange.Substring(Ofset)
             Pos = GetSeparatorPosition(sSinglePageInsert, ","c)
-            If Pos = 0 Then Pos = sSinglePageInsert.Length
+            If Pos = 0 And Not sSinglePageInsert.StartsWith(",") Then Pos = sSinglePageInsert.Length
 
             sSinglePageInsert = sSinglePageInsert.Substring(0, Pos)
             sSinglePageInsert = sSinglePageInsert.ToLower
             ' "all" matches in any case.
             If sSinglePageInsert = "all" Then
                 Add("0", "-1")
-            Else
+            ElseIf Pos > 0 Then ' an empty part adds nothing
 
                 Dim Pos2 As Integer = sSinglePageInsert.IndexOf("-")
                 If Pos2 < 0 Then

@@ -374,6 +374,7 @@ Friend Class CACADProcessor : Inherits CCommon
             If Not RequestACADInstanceEX() Then
                 ' AutoCAD crushed? Emergency situation...
                 ErrorMsgToLog("ProcessACADFile - FAIL 02")
+                RemoveFile(sTmpDocumentFile)
                 Return False
             End If
 

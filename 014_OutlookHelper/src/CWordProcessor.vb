@@ -619,7 +619,7 @@ CleanDoc:
                         Dim objDocRange As CWordRange = objRange.IntersectionWith((New CWordRange(CStr(1), objPages)))
                         ' Unlike GetWordFileInfo, the count is not multiplied by copies. A range
                         ' of 3 to 10 on a 6-page document adds 4.
-                        m_ProcessedPagesCounter += objDocRange.Length()
+                        If Not IsNothing(objDocRange) Then m_ProcessedPagesCounter += objDocRange.Length()
 
                         Call SpannedMsgToLog(" ConvertWordFile(): ExportWordFile() succeed")
 
@@ -698,9 +698,10 @@ CleanDoc:
         Catch ex As Exception
             Call ErrorMsgToLog("  ExportWordFile(): Document export attempt failed!' Exception message = '" & ex.Message & "'.")
 
-            ' On a failed export the destination path is removed, so no partial output is left
-            ' under that name.
-            Call RemoveFile(sDestinationPath)
+            ' On a failed export the partial output is removed, and so is the destination when it
+            ' is only the empty file reserved by CreateUnicueFileName; an existing file stays.
+            Call RemoveFile(sExportedFilePathName)
+            If Not Me.m_bOwervriteExistingFile Then Call RemoveFile(sDestinationPath)
 
             Return False
         End Try

@@ -170,12 +170,12 @@ Partial Friend Class CWordProcessor
                 End If
             Next
 
-            Call SpannedMsgToLog(" PrintWordFile(): try call PrintOut( False, , " & nWDPrint & ", , , , , " & Me.m_nCopiesToPrint & ", '" & sPages & "', , , " & Me.m_bCollatePrintedCopies & ", , , 1, 1, " & twipsPaperWidth & ", " & twipsPaperHeight & " )")
+            Call SpannedMsgToLog(" PrintWordFile(): try call PrintOut( False, , " & nWDPrint & ", , , , , " & Me.m_nCopiesToPrint & ", '" & sPages & "', , , " & Me.m_bCollatePrintedCopies & ", , , , 1, 1, " & twipsPaperWidth & ", " & twipsPaperHeight & " )")
 
             ' Background False: the call returns only after printing is handed off. The paper width
             ' and height (zoom 1 by 1) are given only to fit the pages to the printer's paper.
             If Me.m_bFitPagesToPrinterPageSize Then
-                WordDoc.PrintOut(False, , nWDPrint, , , , , Me.m_nCopiesToPrint, sPages, , , Me.m_bCollatePrintedCopies, , , 1, 1, twipsPaperWidth, twipsPaperHeight)
+                WordDoc.PrintOut(False, , nWDPrint, , , , , Me.m_nCopiesToPrint, sPages, , , Me.m_bCollatePrintedCopies, , , , 1, 1, twipsPaperWidth, twipsPaperHeight)
             Else
                 WordDoc.PrintOut(False, , nWDPrint, , , , , Me.m_nCopiesToPrint, sPages, , , Me.m_bCollatePrintedCopies)
             End If

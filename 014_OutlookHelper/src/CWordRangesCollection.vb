@@ -34,7 +34,8 @@ Friend Class CWordRangesCollection
 
 
     ''' <summary>
-    ''' Returns 0 when ch is absent, the same value as for a separator at the start.
+    ''' Returns 0 when ch is absent, the same value as for a separator at the start; Add tells the
+    ''' two apart by the first character.
     ''' </summary>
     Public Function GetSeparatorPosition(ByRef s As String, ByVal ch As Char) As Integer
         Dim pos As Integer = s.IndexOf(ch)
@@ -57,14 +58,15 @@ Friend Class CWordRangesCollection
         While startPos < sRange.Length
             sSection = sRange.Substring(startPos)
             Dim sectionLength As Integer = GetSeparatorPosition(sSection, ","c)
-            ' With no separator found, the section runs to the end of the string.
-            If sectionLength = 0 Then
+            ' With no separator found, the section runs to the end of the string; a separator at
+            ' the start leaves an empty section, which adds nothing.
+            If sectionLength = 0 And Not sSection.StartsWith(",") Then
                 sectionLength = sSection.Length
             End If
             sSection = sSection.Substring(0, sectionLength).ToLower()
             If sSection = "all" Then
                 Add("0", "-1")
-            Else
+            ElseIf sectionLength > 0 Then
                 Dim dash As Integer = sSection.IndexOf("-")
                 If dash < 0 Then
                     Add(sSection, sSection)

@@ -172,6 +172,7 @@ Class CPDFProcessor : Inherits CCommon
             NuanceApp.Hide()
         Catch currErr As Exception
             SpannedMsgToLog("ProcessPDFFile(): '" & sProcessableFile & "' file loading failed! Exception message: '" & currErr.Message & "'.")
+            If Not IsNothing(PDFDoc) Then FinalReleaseComObject(PDFDoc)
             ReleaseNuanceCOMServerObject(NuanceApp)
             RemoveFile(sProcessableFile)
             Return False
@@ -288,8 +289,8 @@ Class CPDFProcessor : Inherits CCommon
                     Next nCopyNumber '/for each copy to be printed
                 Else
 
-                    ' Uncollated: one single-page job per page, with the range repeated per copy
-                    ' before the next range. Range 1-2 with 2 copies gives pages 1, 2, 1, 2 as
+                    ' Uncollated: one single-page job per page, each page repeated per copy
+                    ' before the next page. Range 1-2 with 2 copies gives pages 1, 1, 2, 2 as
                     ' four jobs.
                     For nRangeIndex = 0 To nTotalQuantityOfPages - 1 Step 1
                         nFromPage = CMath.Maximum(1, m_PagesRange.GeItem(nRangeIndex).m_nFirst) - 1 '0-based page numbers
@@ -304,13 +305,13 @@ Class CPDFProcessor : Inherits CCommon
                             nToPage = (nPageCount - 1) '/all document
 
                         'Just process all pages only once, no copies enbled by app here:
-                        For nCopyNumber = 1 To m_nCopiesToPrint
-                            For nPageNoCounter = nFromPage To nToPage Step 1
+                        For nPageNoCounter = nFromPage To nToPage Step 1
+                            For nCopyNumber = 1 To m_nCopiesToPrint
                                 SpannedMsgToLog(" PrintPDFFile(): attempt to call PrintPagesSilent(" & nPageNoCounter & ", " & nPageNoCounter & ", " & m_nPSLevel & ", " & m_nBinaryOK & ", " & m_nShrinkToFit & " )")
                                 NuanceDoc.PrintPagesSilent(nPageNoCounter, nPageNoCounter, m_nPSLevel, m_nBinaryOK, m_nShrinkToFit)
                                 m_ProcessedPagesCounter = m_ProcessedPagesCounter + 1
-                            Next nPageNoCounter
-                        Next nCopyNumber
+                            Next nCopyNumber
+                        Next nPageNoCounter
                     Next nRangeIndex
 
                 End If '///' If (m_bCollatePrintedCopies) Then
@@ -324,6 +325,8 @@ Class CPDFProcessor : Inherits CCommon
 
         Catch currErr As Exception
             SpannedMsgToLog(" PrintPDFFile() failed. Exception message: '" & currErr.Message & "'")
+            'Return the default printer:
+            If Not IsNothing(DefaultPrinter) Then DefaultPrinter.SetDefaultPrinter(sDefaultPrinterBackup)
             Return False
         End Try '///' to operate process with Word doc
 
