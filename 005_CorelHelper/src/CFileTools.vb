@@ -31,7 +31,7 @@ Public Class CFileTools
             Return Nothing
         End If
         Dim nPos As Integer = sSrcPath.LastIndexOf(".")
-        If nPos <= sSrcPath.LastIndexOf("") Then
+        If nPos <= sSrcPath.LastIndexOf("\") Then
             Return ""
         End If
         GetFileExt = sSrcPath.Substring(nPos)
