@@ -554,7 +554,7 @@ Class CWordProcessor
     Private Function ExportWordFile(ByRef WordDoc As Object, ByVal nStart As Long, ByVal nEnd As Long) As Boolean
         Dim retBoolVal As Boolean = False
         Dim exportFormat As Integer
-        Dim bOptimizeForPrint As Boolean = False
+        Dim bPDFa As Boolean = False
         Dim permanentFilePath As String
 
         permanentFilePath = m_sOutputFilePath
@@ -562,7 +562,7 @@ Class CWordProcessor
             exportFormat = wdExportFormatPDF
         ElseIf ("pdf/a" = m_sOutputFMT) Then
             exportFormat = wdExportFormatPDF
-            bOptimizeForPrint = True
+            bPDFa = True
         ElseIf ("xps" = m_sOutputFMT) Then
             exportFormat = wdExportFormatXPS
         End If
@@ -576,11 +576,11 @@ Class CWordProcessor
             ' range.
             If ((wdExportAllDocument = nStart) And (-1 = nEnd)) Then
 
-                SpannedMsgToLog(" ExportWordFile(): try call ExportAsFixedFormat('" & tempFilePath & "', " & exportFormat & ", False ," & wdPrintAllDocument & ", " & wdExportAllDocument & ", , , " & wdExportDocumentWithMarkup & ", True, True, " & wdExportCreateWordBookmarks & ", True, True, " & bOptimizeForPrint & ")") '- работает
-                ' The last ExportAsFixedFormat argument is UseISO19005_1, so bOptimizeForPrint
+                SpannedMsgToLog(" ExportWordFile(): try call ExportAsFixedFormat('" & tempFilePath & "', " & exportFormat & ", False ," & wdExportOptimizeForPrint & ", " & wdExportAllDocument & ", , , " & wdExportDocumentWithMarkup & ", True, True, " & wdExportCreateWordBookmarks & ", True, True, " & bPDFa & ")") '- работает
+                ' The last ExportAsFixedFormat argument is UseISO19005_1, so bPDFa
                 ' True asks Word for PDF/A output. The fourth argument is OptimizeFor, where 0
                 ' means optimize for print.
-                WordDoc.ExportAsFixedFormat(tempFilePath, exportFormat, False, wdPrintAllDocument, wdExportAllDocument, , , wdExportDocumentContent, True, True, wdExportCreateWordBookmarks, True, True, bOptimizeForPrint)
+                WordDoc.ExportAsFixedFormat(tempFilePath, exportFormat, False, wdExportOptimizeForPrint, wdExportAllDocument, , , wdExportDocumentContent, True, True, wdExportCreateWordBookmarks, True, True, bPDFa)
             Else
                 ' Start 0 is raised to 1 for a from/to export, so a range of 0 to 5 exports pages
                 ' 1 to 5.
@@ -589,8 +589,8 @@ Class CWordProcessor
                     nEnd = CLng(m_nMaxDOCPages.ToString)
                 End If
 
-                SpannedMsgToLog(" ExportWordFile(): try call ExportAsFixedFormat('" & tempFilePath & "', " & exportFormat & ", False ," & wdPrintAllDocument & ", " & wdExportFromTo & ", " & nStart & ", " & nEnd & ", " & wdExportDocumentWithMarkup & ", True, True, " & wdExportCreateWordBookmarks & ", True, True, " & bOptimizeForPrint & ")") '- работает
-                WordDoc.ExportAsFixedFormat(tempFilePath, exportFormat, False, wdPrintAllDocument, wdExportFromTo, nStart, nEnd, wdExportDocumentContent, True, True, wdExportCreateWordBookmarks, True, True, bOptimizeForPrint)
+                SpannedMsgToLog(" ExportWordFile(): try call ExportAsFixedFormat('" & tempFilePath & "', " & exportFormat & ", False ," & wdExportOptimizeForPrint & ", " & wdExportFromTo & ", " & nStart & ", " & nEnd & ", " & wdExportDocumentWithMarkup & ", True, True, " & wdExportCreateWordBookmarks & ", True, True, " & bPDFa & ")") '- работает
+                WordDoc.ExportAsFixedFormat(tempFilePath, exportFormat, False, wdExportOptimizeForPrint, wdExportFromTo, nStart, nEnd, wdExportDocumentContent, True, True, wdExportCreateWordBookmarks, True, True, bPDFa)
             End If
 
             retBoolVal = True

@@ -648,7 +648,7 @@ CleanDoc:
 
         Dim IsNativelyExported As Boolean = False
         Dim nFileFormat As Integer = wdExportFormatPDF
-        Dim bExportDocStructureToPDF As Boolean = False
+        Dim bPDFa As Boolean = False
 
         Dim sDestinationPath As String = Me.m_sOutputFilePath
 
@@ -659,7 +659,7 @@ CleanDoc:
 
         Select Case Me.m_OutputFMT
             Case WordFileFormat.PdfA
-                bExportDocStructureToPDF = True
+                bPDFa = True
             Case WordFileFormat.Xps
                 nFileFormat = wdExportFormatXPS
         End Select
@@ -670,12 +670,12 @@ CleanDoc:
                 WordDoc.SaveAs(sExportedFilePathName)
             ElseIf nStart = 0 And -1 = nEnd Then
                 Call SpannedMsgToLog(" ExportWordFile(): try call ExportAsFixedFormat('" & sExportedFilePathName & "', " & nFileFormat & _
-                        ", False ," & wdExportAllDocument & ", " & wdExportOptimizeForPrint & ", , , " & _
+                        ", False ," & wdExportOptimizeForPrint & ", " & wdExportAllDocument & ", , , " & _
                         wdExportDocumentWithMarkup & ", True, True, " & wdExportCreateWordBookmarks & _
-                        ", True, True, " & bExportDocStructureToPDF & ")")
+                        ", True, True, " & bPDFa & ")")
                 ' Arguments are in Word's ExportAsFixedFormat order. The last one, UseISO19005_1,
                 ' is True only for PdfA, and that alone makes the output PDF/A.
-                WordDoc.ExportAsFixedFormat(sExportedFilePathName, nFileFormat, False, wdExportAllDocument, wdExportOptimizeForPrint, , , wdExportDocumentContent, True, True, wdExportCreateWordBookmarks, True, True, bExportDocStructureToPDF)
+                WordDoc.ExportAsFixedFormat(sExportedFilePathName, nFileFormat, False, wdExportOptimizeForPrint, wdExportAllDocument, , , wdExportDocumentContent, True, True, wdExportCreateWordBookmarks, True, True, bPDFa)
             Else
                 ' Page numbers start at 1, and an open end becomes 999999. Example: range 5 to -1
                 ' is exported as pages 5 to 999999.
@@ -685,12 +685,12 @@ CleanDoc:
                 End If
 
                 Call SpannedMsgToLog(" ExportWordFile(): try call ExportAsFixedFormat('" & sExportedFilePathName & "', " & nFileFormat & _
-                    ", False ," & wdExportAllDocument & ", " & wdExportFromTo & ", " & nStart & ", " & _
+                    ", False ," & wdExportOptimizeForPrint & ", " & wdExportFromTo & ", " & nStart & ", " & _
                     nEnd & ", " & wdExportDocumentWithMarkup & ", True, True, " & wdExportCreateWordBookmarks & _
-                    ", True, True, " & bExportDocStructureToPDF & ")")
+                    ", True, True, " & bPDFa & ")")
                 ' The fifth argument is the Range parameter; 3 limits the export to the From and
                 ' To pages.
-                WordDoc.ExportAsFixedFormat(sExportedFilePathName, nFileFormat, False, wdExportAllDocument, wdExportFromTo, nStart, nEnd, wdExportDocumentContent, True, True, wdExportCreateWordBookmarks, True, True, bExportDocStructureToPDF)
+                WordDoc.ExportAsFixedFormat(sExportedFilePathName, nFileFormat, False, wdExportOptimizeForPrint, wdExportFromTo, nStart, nEnd, wdExportDocumentContent, True, True, wdExportCreateWordBookmarks, True, True, bPDFa)
             End If
 
             IsNativelyExported = True
