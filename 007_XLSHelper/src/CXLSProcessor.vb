@@ -568,7 +568,7 @@ Partial Class CXLSProcessor
                     ' Arguments are type, file, quality 0 (standard), include document
                     ' properties, keep print areas, pages nStart to nEnd, and don't open after
                     ' publishing.
-                    itfXLBook.ExportAsFixedFormat(nExportFormat, sConvFileNewName, 0, True, False, nStart, nEnd, False)
+                    itfXLBook.ExportAsFixedFormat(nExportFormat, sConvFileNewName, xlQualityStandard, True, False, nStart, nEnd, False)
                     bSuccess = True
                 Case XlFixedFormatType.xlTypeXLSX, XlFixedFormatType.xlTypeXLS
                     SpannedMsgToLog(" ExportExcelFile(): try call SaveAs('" + sConvFileNewName + "', " + CStr(nExportFormat) + ")")

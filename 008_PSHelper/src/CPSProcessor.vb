@@ -163,7 +163,7 @@ Class CPSProcessor
                     ' bRes is overwritten for each range, so the result is that of the last one.
                     If nItemsQuantity > 0 Then
                         For i As Integer = 0 To nItemsQuantity - 1
-                            If (m_PagesRange.GeItem(i).m_nFirst = 0 And m_PagesRange.GeItem(i).m_nLast = -1) Then
+                            If (m_PagesRange.GeItem(i).m_nFirst = 0 And m_PagesRange.GeItem(i).m_nLast = CRange.nLAST) Then
                                 SpannedMsgToLog(" ProcessPSFile(): try call PS2Printer(" & m_sPrinterName & ", " & sPSFile & ", " & m_nCopiesToPrint & ")")
                                 bRes = PS2Printer(m_sPrinterName, sPSFile, m_nCopiesToPrint) <> 0
                                 If bRes Then

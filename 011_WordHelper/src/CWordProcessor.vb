@@ -21,7 +21,7 @@ Class CWordProcessor
 
     'WdSaveOptions.
     Const wdDoNotSaveChanges As Integer = 0
-    'WdPrintOutCopy
+    'WdPrintOutRange
     Const wdPrintAllDocument As Int32 = 0
 
     'The WdExportFormat
@@ -458,7 +458,7 @@ Class CWordProcessor
                     ' nWDPrint is 0 it stays 0 for the remaining ranges, and sPages is still
                     ' passed.
                     If (("0" = sPrintstart) And (m_nMaxDOCPages.ToString = sPrintEnd)) Then
-                        nWDPrint = 0
+                        nWDPrint = wdPrintAllDocument
                     End If
 
                     Dim nTotalPagesNum As Int32

@@ -33,7 +33,7 @@ Friend Class CMessageProcessor
     Public m_sOutputFMT As String
     Public m_bSplitAttachment As Boolean = False 'if true attachment should be extracted
     Public m_bUnreadOnly As Boolean = False 'if it's true, then only unread inbox messages will be downloaded from Outlook
-    Public m_nMSGHeader As HeaderUsage = 0 '0-just skip header, 1-put header to output TXT file, 2-insert header to output MSG file
+    Public m_nMSGHeader As HeaderUsage = HeaderUsage.Skip '0-just skip header, 1-put header to output TXT file, 2-insert header to output MSG file
     Public m_bUpdateFields As Boolean = False 'if it's true the Word document fields should be updated
 
     'current helper state variables: output

@@ -681,7 +681,7 @@ CleanDoc:
                 ' is exported as pages 5 to 999999.
                 nStart = CMath.Maximum(1, nStart)
                 If -1 = nEnd Then
-                    nEnd = 999999.ToString
+                    nEnd = CWordRange.MAXVALUE
                 End If
 
                 Call SpannedMsgToLog(" ExportWordFile(): try call ExportAsFixedFormat('" & sExportedFilePathName & "', " & nFileFormat & _
