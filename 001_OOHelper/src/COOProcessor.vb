@@ -70,8 +70,7 @@ Class COOProcessor
     'Create a com.sun.star.beans.PropertyValue struct and
     'fill it with the given data
     Public Function MakePropertyValue(ByVal cName As Object, ByVal uValue As Object, ByRef oSM As Object) As Object
-        Dim oDesktop = oSM
-        Dim oPropertyValue As Object = oDesktop.Bridge_GetStruct("com.sun.star.beans.PropertyValue")
+        Dim oPropertyValue As Object = oSM.Bridge_GetStruct("com.sun.star.beans.PropertyValue")
         oPropertyValue.Name = cName
         oPropertyValue.Value = uValue
         Return oPropertyValue

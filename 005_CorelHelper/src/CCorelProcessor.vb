@@ -266,7 +266,7 @@ Class CCorelProcessor
                 ' Place pages as in document by default
                 cdrFile.PrintSettings.Layout.Placement = prnPlaceAsInDocument
                 ' Detect pages larger than the paper
-                For Each objPage In CObj(cdrFile.Pages)
+                For Each objPage In cdrFile.Pages
                     ' Paper sizes are divided by 25.4, so they are treated as millimetres and page
                     ' sizes as inches. A4 paper 210 mm wide gives 8.27, so an 8.5-inch-wide page
                     ' triggers fit-to-page.

@@ -75,7 +75,7 @@ Public Class CLogging
 
     Public Sub SpannedMsgToLog(msg As String)
         ' Write a message to the Spaned log file
-        TextMsgToLog("<span>" & msg & " (" & CDate(Now()).ToLocalTime().ToString() & ")</span>")
+        TextMsgToLog("<span>" & msg & " (" & Now().ToLocalTime().ToString() & ")</span>")
     End Sub
 
     Public Sub ErrorMsgToLog(msg As String)

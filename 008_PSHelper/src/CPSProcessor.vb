@@ -98,7 +98,7 @@ Class CPSProcessor
                 m_sPSFile = CType(arrArgs.GetValue(2), String)
                 m_sOutputFMT = CType(arrArgs.GetValue(3).ToLower, String)
                 m_sOutputFilePath = CType(arrArgs.GetValue(4), String)
-                SetLogFilePath(CType(arrArgs.GetValue(6).ToString.ToLower, String))
+                SetLogFilePath(arrArgs.GetValue(6).ToString.ToLower)
                 bRes = True
             ' bRes stays False, so an unknown action is logged as a failed load.
             Case Else
@@ -230,8 +230,6 @@ Class CPSProcessor
 
 
         If nItemsQuantity > 0 Then
-            Dim nMaxPage As Integer = 99999
-
             For i As Integer = 0 To nItemsQuantity - 1
                 If nOnlyItem >= 0 And i <> nOnlyItem Then Continue For
                 ' Negative first pages are raised to 0, for example -2 becomes 0. The last page is

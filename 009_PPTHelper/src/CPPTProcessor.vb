@@ -240,9 +240,8 @@ Partial Class CPPTProcessor : Inherits CCommon
 
         Try
             SpannedMsgToLog("GetPPTFileInfo(): Attempt to call itfPresentation.Slides.Count()")
-            Dim ppSlidesCount As Object = itfPresentation.Slides.Count()
             ' The slide count is reported through the processed-pages counter.
-            m_ProcessedPagesCounter = CInt(ppSlidesCount)
+            m_ProcessedPagesCounter = CInt(itfPresentation.Slides.Count())
             Return True
         Catch e As Exception
             ErrorMsgToLog("GetPPTFileInfo(): failed attempt in getting to PowerPoint document info! Exception message: '" & e.Message & "'.")

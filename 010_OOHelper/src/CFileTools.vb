@@ -189,7 +189,7 @@ Public Class CFileTools : Inherits CLogging
     End Function 'RemoveAttribute
 
     Public Shared Function AddAttribute(ByVal attributes As FileAttributes, ByVal attributesToAdd As FileAttributes) As FileAttributes
-        Return CType(attributes Or attributesToAdd, FileAttributes)
+        Return attributes Or attributesToAdd
     End Function 'AddAttribute
 
     Function GetFileLength(ByRef sFilePath As String) As Long

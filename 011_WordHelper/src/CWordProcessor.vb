@@ -586,7 +586,7 @@ Class CWordProcessor
                 ' 1 to 5.
                 nStart = CLng(Maximum(1, CInt(nStart)))   'Попытка части стандартных ворд - инструментев работать с индексацией с 0, так что всё, с чем не может справиться ворд (ошибки ворда или глюки ворда (разбираться самим лень)), мы переводим впотоке в виду (поэтому будьте внимательны и не смешивайте тип экспортуемого документа).
                 If (-1 = nEnd) Then
-                    nEnd = CLng(m_nMaxDOCPages.ToString)
+                    nEnd = m_nMaxDOCPages
                 End If
 
                 SpannedMsgToLog(" ExportWordFile(): try call ExportAsFixedFormat('" & tempFilePath & "', " & exportFormat & ", False ," & wdExportOptimizeForPrint & ", " & wdExportFromTo & ", " & nStart & ", " & nEnd & ", " & wdExportDocumentWithMarkup & ", True, True, " & wdExportCreateWordBookmarks & ", True, True, " & bPDFa & ")") '- работает

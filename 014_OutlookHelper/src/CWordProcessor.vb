@@ -181,8 +181,7 @@ Partial Friend Class CWordProcessor : Inherits CCommon
     ''' Matching ignores case. Any name other than these four returns -1.
     ''' </summary>
     Public Function EncodingName2ID(ByVal sEnc As String) As Integer
-        Dim sLC As String = sEnc.ToLower
-        Select Case sLC
+        Select Case sEnc.ToLower
             Case "utf-8"
                 Return msoEncodingUTF8
             Case "koi8-r"
@@ -269,11 +268,8 @@ Partial Friend Class CWordProcessor : Inherits CCommon
 
         Dim sProcessableDocFile As String = GetProcessableDocumentFile(Me.m_sDocFile)
 
-        Dim sCOMObjectName As String
-
         Try
-            sCOMObjectName = "Word.Application"
-            objApp = Me.GetCOMServerObject(sCOMObjectName, New COMServerQuit(AddressOf WordQuit))
+            objApp = Me.GetCOMServerObject("Word.Application", New COMServerQuit(AddressOf WordQuit))
         Catch ex As Exception
             Call ErrorMsgToLog("ProcessWordFile(): 'Word.Application' instance creation failed! Exception message: '" & ex.Message & "'.")
             Return False
@@ -573,7 +569,7 @@ CleanDoc:
                 ' Each requested range is clipped to 1..page count, multiplied by copies and
                 ' added. Example: range 3 to 10 on a 6-page document with 2 copies adds 4 * 2 = 8.
                 ' A range wholly outside the document adds nothing.
-                Dim objRange As CWordRange = m_PagesRange.GeItem(iI).IntersectionWith((New CWordRange(CStr(1), objPages)))
+                Dim objRange As CWordRange = m_PagesRange.GeItem(iI).IntersectionWith((New CWordRange("1", objPages)))
 
                 If Not IsNothing(objRange) Then
                     m_ProcessedPagesCounter += objRange.Length() * m_nCopiesToPrint
@@ -616,7 +612,7 @@ CleanDoc:
                         bRet = True
 
                         Dim objPages As Object = WordDoc.ComputeStatistics(wdStatisticPages)
-                        Dim objDocRange As CWordRange = objRange.IntersectionWith((New CWordRange(CStr(1), objPages)))
+                        Dim objDocRange As CWordRange = objRange.IntersectionWith((New CWordRange("1", objPages)))
                         ' Unlike GetWordFileInfo, the count is not multiplied by copies. A range
                         ' of 3 to 10 on a 6-page document adds 4.
                         If Not IsNothing(objDocRange) Then m_ProcessedPagesCounter += objDocRange.Length()

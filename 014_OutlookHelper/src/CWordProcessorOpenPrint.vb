@@ -164,7 +164,7 @@ Partial Friend Class CWordProcessor
                 End If
 
                 ' The document's pages in the range, times the copies.
-                Dim objDocRange As CWordRange = objRange.IntersectionWith(New CWordRange(CStr(1), objPages))
+                Dim objDocRange As CWordRange = objRange.IntersectionWith(New CWordRange("1", objPages))
                 If Not IsNothing(objDocRange) Then
                     m_ProcessedPagesCounter += objDocRange.Length() * Me.m_nCopiesToPrint
                 End If

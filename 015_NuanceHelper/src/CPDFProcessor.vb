@@ -246,7 +246,6 @@ Class CPDFProcessor : Inherits CCommon
                 Return False
             End If '///' If (Not QuickSetDefaultPrinter(m_sPrinterName)) Then
 
-            Dim sTempPrintTargetFile As String = ""
             'Process all the ranges declared in collection:
             nTotalQuantityOfPages = m_PagesRange.GetItemsQuantity()
 
