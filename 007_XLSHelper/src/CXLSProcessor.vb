@@ -294,8 +294,8 @@ Partial Class CXLSProcessor
         culture = System.Threading.Thread.CurrentThread.CurrentCulture
         ' Switch the thread to en-US for all the automation calls below, because late-bound
         ' calls can depend on the thread culture. Every exit after this line must restore the
-        ' saved culture (see 330 and 361). The early return at 270 comes before the switch, so
-        ' it has nothing to restore.
+        ' saved culture (see the open failure and the end of the method). The early return
+        ' when the server cannot be created comes before the switch, so it has nothing to restore.
         System.Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
         '============================================================================================
         '@ Hide Main window
