@@ -32,9 +32,9 @@ Class COOProcessor
 
             ' Print needs indexes 2 to 7: file, printer, copies, collate flag, page filter, log
             ' setting.
-            Dim i As Integer = 8
-            If sArg.Length < i Then
-                MsgToConsole("OOHelperLoadCMD(): Not enough quantity of arguments error! Recieved only " & sArg.Length & " of " & i & ".")
+            Dim nMinArgumentsCount As Integer = 8
+            If sArg.Length < nMinArgumentsCount Then
+                MsgToConsole("OOHelperLoadCMD(): Not enough quantity of arguments error! Recieved only " & sArg.Length & " of " & nMinArgumentsCount & ".")
                 Return False ' Not enough quantity of arguments
             End If
 
@@ -49,9 +49,9 @@ Class COOProcessor
         ElseIf m_sHelperAction = m_sCONVERT Then
             ' Convert needs indexes 2 to 6: file, format, output path, overwrite flag, log
             ' setting.
-            Dim i As Integer = 7
-            If sArg.Length < i Then
-                MsgToConsole("OOHelperLoadCMD(): Not enough quantity of arguments error! Recieved only " & sArg.Length & " of " & i & ".")
+            Dim nMinArgumentsCount As Integer = 7
+            If sArg.Length < nMinArgumentsCount Then
+                MsgToConsole("OOHelperLoadCMD(): Not enough quantity of arguments error! Recieved only " & sArg.Length & " of " & nMinArgumentsCount & ".")
                 Return False ' Not enough quantity of arguments
             End If
             m_sOOFile = CType(sArg.GetValue(2), String)

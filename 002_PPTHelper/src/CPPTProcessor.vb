@@ -43,10 +43,10 @@ Class CPPTProcessor
         m_sHelperAction = ArgsArray.GetValue(1).ToString.ToLower
 
         If m_sHelperAction = m_sPRINT Then
-            Const nSlidesRangeWarning As Integer = 8
+            Const nMinArgumentsCount As Integer = 8
 
-            If ArgsArray.Length < nSlidesRangeWarning Then
-                Me.MsgToConsole("PPTHelperLoadCMD(): Not enough quantity of arguments error! Recieved only " & ArgsArray.Length & " of " & nSlidesRangeWarning & ".")
+            If ArgsArray.Length < nMinArgumentsCount Then
+                Me.MsgToConsole("PPTHelperLoadCMD(): Not enough quantity of arguments error! Recieved only " & ArgsArray.Length & " of " & nMinArgumentsCount & ".")
                 Return False
             End If
 
@@ -62,10 +62,10 @@ Class CPPTProcessor
             bRezult = True
 
         ElseIf m_sHelperAction = m_sCONVERT Then
-            Const nSlidesRangeWarning As Integer = 8
+            Const nMinArgumentsCount As Integer = 8
 
-            If ArgsArray.Length < nSlidesRangeWarning Then
-                Me.MsgToConsole("PPTHelperLoadCMD(): Not enough quantity of arguments error! Recieved only " & ArgsArray.Length & " of " & nSlidesRangeWarning & ".")
+            If ArgsArray.Length < nMinArgumentsCount Then
+                Me.MsgToConsole("PPTHelperLoadCMD(): Not enough quantity of arguments error! Recieved only " & ArgsArray.Length & " of " & nMinArgumentsCount & ".")
                 Return False
             End If
 
@@ -107,7 +107,7 @@ Class CPPTProcessor
             Return False
         End If
 
-        Dim ItfPresentations As Object
+        Dim ItfPresentation As Object
         Dim PPT As Object
 
         Try
@@ -132,7 +132,7 @@ Class CPPTProcessor
 
         Try
             Me.SpannedMsgToLog("ProcessPPTFile(): attempt to open file '" & m_sDocumentFile & "'.")
-            ItfPresentations = PPT.Presentations.Open(m_sDocumentFile, 1, 0, 0)
+            ItfPresentation = PPT.Presentations.Open(m_sDocumentFile, 1, 0, 0)
         Catch ex As Exception
             Me.SpannedMsgToLog("ProcessPPTFile(): '" & m_sDocumentFile & "' file loading failed! Exception message: '" & ex.Message & "'.")
             ' The release at the end of the method is not reached from this return, so it happens
@@ -142,14 +142,14 @@ Class CPPTProcessor
         End Try
 
         Try
-            If Me.IsComObject(ItfPresentations) = True Then
+            If Me.IsComObject(ItfPresentation) = True Then
                 Me.SpannedMsgToLog("ProcessPPTFile(): Document is loaded: '" & m_sDocumentFile & "'.")
                 Try
                     ' Val reads the leading number of Version, so "12.0" gives 12. Final is
                     ' touched only above 11. A failure is logged and processing goes on.
                     If Val(PPT.Version) > 11 Then
-                        If ItfPresentations.Final Then
-                            ItfPresentations.Final = False
+                        If ItfPresentation.Final Then
+                            ItfPresentation.Final = False
                             Me.SpannedMsgToLog(" ProcessPPTFile(): 'Mark as final' feature is unchecked.")
                         End If
                     End If
@@ -158,20 +158,20 @@ Class CPPTProcessor
                 End Try
 
                 If m_sHelperAction = m_sPRINT Then
-                    bResult = Me.PrintPPTFile(ItfPresentations)
+                    bResult = Me.PrintPPTFile(ItfPresentation)
                 ElseIf m_sHelperAction = m_sCONVERT Then
-                    bResult = Me.ConvertPPTFile(ItfPresentations)
+                    bResult = Me.ConvertPPTFile(ItfPresentation)
                 Else
                     Me.SpannedMsgToLog("ProcessPPTFile() error: Invalid action name: '" & m_sHelperAction & "'!")
                 End If
 
                 ' Setting Saved to True (-1) keeps Close from treating the unmarked Final flag or
                 ' added print ranges as unsaved changes.
-                ItfPresentations.Saved = -1
-                ItfPresentations.Close()
+                ItfPresentation.Saved = -1
+                ItfPresentation.Close()
                 ' This drops the runtime wrapper of the presentation before the application itself
                 ' is released below.
-                Me.FinalReleaseComObject(ItfPresentations)
+                Me.FinalReleaseComObject(ItfPresentation)
             End If
 
         Catch ex As Exception

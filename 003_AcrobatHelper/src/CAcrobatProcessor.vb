@@ -30,37 +30,37 @@ Class CAcrobatProcessor
         ' Parses the command line. Returns True only for the print action with all 14
         ' arguments present.
         AcrobatHelperLoadCMD = False
-        Dim nArguments() As String = Environment.GetCommandLineArgs()
+        Dim sArguments() As String = Environment.GetCommandLineArgs()
         ' The log path is set to "no" until argument 13 is read.
         SetLogFilePath("no")
-        If nArguments.Length < 2 Then
+        If sArguments.Length < 2 Then
             MsgToConsole("AcrobatHelperLoadCMD(): Not enough quantity of arguments error!")
             Exit Function
         End If
-        m_sHelperAction = nArguments.GetValue(1).ToString.ToLower
+        m_sHelperAction = sArguments.GetValue(1).ToString.ToLower
         If m_sHelperAction = m_sPRINT Then
             ' Index 0 is the program, 1 the action and 2 to 13 the print settings, so 14 in
             ' all.
             Dim nMinArgumentsCounter As Integer = 14 ' default qty is 14 arguments
-            If nArguments.Length < nMinArgumentsCounter Then
+            If sArguments.Length < nMinArgumentsCounter Then
                 MsgToConsole("AcrobatHelperLoadCMD(): Not enough quantity of arguments error! " &
-                                     "Recieved only " & nArguments.Length & " of " & nMinArgumentsCounter & ".")
+                                     "Recieved only " & sArguments.Length & " of " & nMinArgumentsCounter & ".")
                 Exit Function
             End If
-            m_sPDFFile = nArguments.GetValue(2) ' File path
-            m_sPrinterName = nArguments.GetValue(3) ' Printer name
-            m_nCopiesToPrint = Convert.ToInt32(nArguments.GetValue(4)) ' Copies to print
+            m_sPDFFile = sArguments.GetValue(2) ' File path
+            m_sPrinterName = sArguments.GetValue(3) ' Printer name
+            m_nCopiesToPrint = Convert.ToInt32(sArguments.GetValue(4)) ' Copies to print
             ' Flags arrive as integers, so any non-zero value is True. Text such as "true"
             ' makes Convert.ToInt32 throw.
-            m_bCollatePrintedCopies = Convert.ToBoolean(Convert.ToInt32(nArguments.GetValue(5))) ' Collate
-            m_bPrintAsImage = Convert.ToBoolean(Convert.ToInt32(nArguments.GetValue(6))) ' Print as image
-            m_nBitmapDPI = Convert.ToInt32(nArguments.GetValue(7)) ' DPI
-            m_nPagesHandling = Choose(Convert.ToInt32(nArguments.GetValue(8)), PagesHandling.none, PagesHandling.fit, PagesHandling.shrink, PagesHandling.tileLarge, PagesHandling.tileAll, PagesHandling.nUp, PagesHandling.booklet) ' Pages handling ( 1 - none,  2 - fit,  3 - shrink,   4 - tileLarge,  5 - tileAll,  6 - nUp,  7 - booklet )
-            m_bCenterPages = Convert.ToBoolean(Convert.ToInt32(nArguments.GetValue(9))) ' Center pages
-            m_bAutorotatePages = Convert.ToBoolean(Convert.ToInt32(nArguments.GetValue(10))) ' Autorotate pages
-            m_bChooseTrayBySize = Convert.ToBoolean(Convert.ToInt32(nArguments.GetValue(11))) ' Choose tray by PDF pages size
-            m_PagesRange.Add(nArguments.GetValue(12)) ' range
-            SetLogFilePath(nArguments.GetValue(13).ToString.ToLower)
+            m_bCollatePrintedCopies = Convert.ToBoolean(Convert.ToInt32(sArguments.GetValue(5))) ' Collate
+            m_bPrintAsImage = Convert.ToBoolean(Convert.ToInt32(sArguments.GetValue(6))) ' Print as image
+            m_nBitmapDPI = Convert.ToInt32(sArguments.GetValue(7)) ' DPI
+            m_nPagesHandling = Choose(Convert.ToInt32(sArguments.GetValue(8)), PagesHandling.none, PagesHandling.fit, PagesHandling.shrink, PagesHandling.tileLarge, PagesHandling.tileAll, PagesHandling.nUp, PagesHandling.booklet) ' Pages handling ( 1 - none,  2 - fit,  3 - shrink,   4 - tileLarge,  5 - tileAll,  6 - nUp,  7 - booklet )
+            m_bCenterPages = Convert.ToBoolean(Convert.ToInt32(sArguments.GetValue(9))) ' Center pages
+            m_bAutorotatePages = Convert.ToBoolean(Convert.ToInt32(sArguments.GetValue(10))) ' Autorotate pages
+            m_bChooseTrayBySize = Convert.ToBoolean(Convert.ToInt32(sArguments.GetValue(11))) ' Choose tray by PDF pages size
+            m_PagesRange.Add(sArguments.GetValue(12)) ' range
+            SetLogFilePath(sArguments.GetValue(13).ToString.ToLower)
             AcrobatHelperLoadCMD = True
         End If
         SpannedMsgToLog("AcrobatHelperLoadCMD() succeed.")
@@ -85,17 +85,17 @@ Class CAcrobatProcessor
             Exit Function
         End If
         ' Every exit after this point calls RemoveFile on this path.
-        Dim sPDFFile_ = GetProcessableDocumentFile(m_sPDFFile, "AcrobatHelper")
-        If Not CanReadTheFile(sPDFFile_) Then
-            ErrorMsgToLog("ProcessAcrobatFile(): Unable to read from file '" & sPDFFile_ & "'.")
-            RemoveFile(sPDFFile_)
+        Dim sPDFFile = GetProcessableDocumentFile(m_sPDFFile, "AcrobatHelper")
+        If Not CanReadTheFile(sPDFFile) Then
+            ErrorMsgToLog("ProcessAcrobatFile(): Unable to read from file '" & sPDFFile & "'.")
+            RemoveFile(sPDFFile)
             Exit Function
         End If
         Try
             Acrobat = GetCOMServerObject("AcroExch.App", AddressOf AcrobatQuit) '1. Create App Object
         Catch ex As Exception
             ErrorMsgToLog("ProcessAcrobatFile(): 'AcroExch.App' instance creation failed! Exception message: '" & ex.Message & "'.")
-            RemoveFile(sPDFFile_)
+            RemoveFile(sPDFFile)
             Exit Function
         End Try
         Try
@@ -113,26 +113,26 @@ Class CAcrobatProcessor
         Catch ex As Exception
             ErrorMsgToLog("ProcessAcrobatFile(): fail in CreateObject('AcroExch.AVDoc'). Exception message: '" & ex.Message & "'.")
             ReleaseCOMServerObject()
-            RemoveFile(sPDFFile_)
+            RemoveFile(sPDFFile)
             Exit Function
         End Try
         Try               '3. Load up the current file
-            SpannedMsgToLog("ProcessAcrobatFile(): Attempt to open file '" & sPDFFile_ & "'.")
+            SpannedMsgToLog("ProcessAcrobatFile(): Attempt to open file '" & sPDFFile & "'.")
             ' Open reports failure by returning False, so it is turned into an exception to
             ' share the cleanup below.
-            If AVDocument.Open(sPDFFile_, "") = False Then
-                Throw New Exception("AVDocument.Open('" & sPDFFile_ & "') failed!")
+            If AVDocument.Open(sPDFFile, "") = False Then
+                Throw New Exception("AVDocument.Open('" & sPDFFile & "') failed!")
             End If
         Catch ex As Exception
-            ErrorMsgToLog("ProcessAcrobatFile(): '" & sPDFFile_ & "' file loading failed! Exception message: '" & ex.Message & "'.")
+            ErrorMsgToLog("ProcessAcrobatFile(): '" & sPDFFile & "' file loading failed! Exception message: '" & ex.Message & "'.")
             FinalReleaseComObject(AVDocument)
             ReleaseCOMServerObject()
-            RemoveFile(sPDFFile_)
+            RemoveFile(sPDFFile)
             Exit Function
         End Try
         Try
             If IsComObject(AVDocument) Then
-                SpannedMsgToLog("ProcessAcrobatFile(): Document is loaded: '" & sPDFFile_ & "'.")
+                SpannedMsgToLog("ProcessAcrobatFile(): Document is loaded: '" & sPDFFile & "'.")
                 If m_sHelperAction = m_sPRINT Then
                     ProcessAcrobatFile = PrintAcrobatFile(AVDocument)
                 Else
@@ -148,7 +148,7 @@ Class CAcrobatProcessor
         ' Reached after both success and failure, so the server is released and the file
         ' removed either way.
         ReleaseCOMServerObject()
-        RemoveFile(sPDFFile_)
+        RemoveFile(sPDFFile)
     End Function
     '---------------------------------------------------------------------------------------------------
     Private Function PrintAcrobatFile(ByRef AVDocument As Object) As Boolean ' ref AVDoc

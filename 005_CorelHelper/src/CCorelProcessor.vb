@@ -146,13 +146,13 @@ Class CCorelProcessor
 
         Dim bResult As Boolean = False
         SpannedMsgToLog("ProcessCorelFile(): Attempt to process document file '" & m_sDocFile & "'.")
-        Dim x, cdrFile As Object
+        Dim cdrApp, cdrFile As Object
         Dim sOpenFileName As String = GetProcessableDocumentFile(m_sDocFile)
 
         'Create a Corel instance
         Try
 
-            x = GetCOMServerObject("CorelDRAW.Application", AddressOf CorelQuit)
+            cdrApp = GetCOMServerObject("CorelDRAW.Application", AddressOf CorelQuit)
 
         Catch ex As Exception
             SpannedMsgToLog("ProcessCorelFile(): 'CorelDRAW.Application' instance creation failed! Exception message: '" & ex.Message & "'.")
@@ -165,8 +165,8 @@ Class CCorelProcessor
             ' server obtained another way keeps its state. A failure here is logged and processing
             ' goes on.
             If GetCOMServerCreationStatus() = iCOMServerCreationStatus.nCreateObject Then
-                x.Visible = False
-                x.StartupMode = cdrStartupDoNothing
+                cdrApp.Visible = False
+                cdrApp.StartupMode = cdrStartupDoNothing
             End If
         Catch ex As Exception
             SpannedMsgToLog("ProcessCorelFile(): FAIL in changing application visibility. Exception message: '" & ex.Message & "'.")
@@ -176,7 +176,7 @@ Class CCorelProcessor
         ' Open file
         Try
             SpannedMsgToLog("ProcessCorelFile(): Attempt to open file '" & sOpenFileName & "'.")
-            cdrFile = x.OpenDocument(sOpenFileName, nOpenMode)
+            cdrFile = cdrApp.OpenDocument(sOpenFileName, nOpenMode)
         Catch ex As Exception
             SpannedMsgToLog("ProcessCorelFile(): '" & sOpenFileName & "' file loading failed! Exception message: '" & ex.Message & "'.")
             ' The server is released before returning, so a failed open does not leave the

@@ -64,17 +64,17 @@ Friend Class CPrinterInfo
         Dim hPrinter As IntPtr
         Dim pInfoBuf As IntPtr
         Dim tPI2 As PRINTER_INFO_2 = Nothing
-        Dim nJobs As Integer
-        nJobs = OpenPrinter(sPrinterName, hPrinter, 0)
-        If nJobs = 0 Then
+        Dim nResult As Integer
+        nResult = OpenPrinter(sPrinterName, hPrinter, 0)
+        If nResult = 0 Then
             Throw New Win32Exception(Marshal.GetLastWin32Error)
         End If
 
         ' The first call, with no buffer, only reports the needed size in pcbNeeded.
-        nJobs = GetPrinter(hPrinter, 2, Nothing, 0, pcbNeeded)
+        nResult = GetPrinter(hPrinter, 2, Nothing, 0, pcbNeeded)
         pInfoBuf = Marshal.AllocHGlobal(pcbNeeded)
-        nJobs = GetPrinter(hPrinter, 2, pInfoBuf, pcbNeeded, pcbNeeded)
-        If (nJobs = 0) Then
+        nResult = GetPrinter(hPrinter, 2, pInfoBuf, pcbNeeded, pcbNeeded)
+        If (nResult = 0) Then
             Dim nError As Integer = Marshal.GetLastWin32Error
             Marshal.FreeHGlobal(pInfoBuf)
             ClosePrinter(hPrinter)

@@ -169,11 +169,11 @@ Partial Class CXLSProcessor
         '  universal document converter printers
         Try
             Dim prnInfo As New CPrinterInfo
-            Dim sPrnName As String = prnInfo.GetPrinterDriverName(m_sPrinterName)
+            Dim sDriverName As String = prnInfo.GetPrinterDriverName(m_sPrinterName)
             ' This runs after the zoom parsing above so that it overrides any zoom or fit
             ' mode. For printers whose driver name contains this text, zoom is forced back to
             ' 100.
-            If sPrnName.ToLower.Contains("universal document converter") _
+            If sDriverName.ToLower.Contains("universal document converter") _
                 And m_nWSZoom <> 100 Then m_nWSZoom = 100
         Catch ex As Exception
             SpannedMsgToLog("XLSHelperLoadCMD() fail in printer driver name detection. Exception message: " + ex.ToString)

@@ -135,22 +135,22 @@ Public Class CFileTools : Inherits CLogging
     End Function
     'DO NOT USE: it's not the best way, depreciated
     Public Function GetTXTFileEncoding(ByRef sPath As String) As Encoding
-        Dim ASCII As Encoding = Encoding.ASCII
+        Dim FoundEncoding As Encoding = Encoding.ASCII
         ' VB array bounds are inclusive, so this holds five bytes; only the first four are read.
         Dim aBuf(4) As Byte
         Try
             Using fileStream As System.IO.FileStream = New System.IO.FileStream(sPath, System.IO.FileMode.Open, System.IO.FileAccess.Read)
                 ' Files under four bytes, short reads and open failures all yield ASCII.
-                If (fileStream.Length < 4) Then Return ASCII
-                If (fileStream.Read(aBuf, 0, 4) <> 4) Then Return ASCII
-                ASCII = DetectEncodingFromBom(aBuf)
-                Me.SpannedMsgToLog("GetTXTFileEncoding(): '" & ASCII.ToString() & "' encoding detected.")
+                If (fileStream.Length < 4) Then Return FoundEncoding
+                If (fileStream.Read(aBuf, 0, 4) <> 4) Then Return FoundEncoding
+                FoundEncoding = DetectEncodingFromBom(aBuf)
+                Me.SpannedMsgToLog("GetTXTFileEncoding(): '" & FoundEncoding.ToString() & "' encoding detected.")
             End Using
         Catch ex As Exception
             Me.ErrorMsgToLog("GetTXTFileEncoding(): failed! Exception text: '" & ex.Message & "'")
         End Try
 
-        Return ASCII
+        Return FoundEncoding
     End Function
     Public Function CopyFile(ByRef sSrcPath As String, ByRef sDstPath As String) As Boolean
         If Not Me.IsFileExists(sSrcPath) Then Me.ErrorMsgToLog("CopyFile() FAILED: File '" & sSrcPath & "' is not found!")

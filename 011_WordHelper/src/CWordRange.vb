@@ -65,14 +65,14 @@ Class CWordRangesCollection
                 Add("0", "-1")
             ElseIf Pos > 0 Then ' an empty part adds nothing
 
-                Dim Pos2 As Integer = sSinglePageInsert.IndexOf("-")
-                If Pos2 < 0 Then
+                Dim nDashPos As Integer = sSinglePageInsert.IndexOf("-")
+                If nDashPos < 0 Then
                     Add(sSinglePageInsert, sSinglePageInsert)
                 Else
                     Dim sFirst, sLast As String
-                    sFirst = sSinglePageInsert.Substring(0, Pos2)
+                    sFirst = sSinglePageInsert.Substring(0, nDashPos)
                     ' Splits at the first dash only.
-                    sLast = sSinglePageInsert.Substring(Pos2 + 1, sSinglePageInsert.Length - Pos2 - 1)
+                    sLast = sSinglePageInsert.Substring(nDashPos + 1, sSinglePageInsert.Length - nDashPos - 1)
                     Add(sFirst, sLast)
                 End If
             End If

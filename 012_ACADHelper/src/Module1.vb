@@ -1,10 +1,10 @@
 Module Module1
     Public Sub Main()
         ' Создание собственного экземпляра класса процессора...
-        Dim rClass As New CACADProcessor
+        Dim objACADProcessor As New CACADProcessor
 
         ' use words...
-        With rClass
+        With objACADProcessor
             If .ACADHelperLoadCMD() Then
                 If .ProcessACADFile() Then
                     ' this is not a real ACAD Process exiting...
@@ -18,7 +18,7 @@ Module Module1
 
         ' Runs on every path, both after ACADHelperLoadCMD fails and after the CloseHelperApp call
         ' above.
-        rClass.CloseHelperApp(False)
+        objACADProcessor.CloseHelperApp(False)
     End Sub
 
 End Module

@@ -541,10 +541,10 @@ Friend Class CMessageProcessor
         Dim sResult As String = ""
         If Not IsNothing(item) Then
             Dim jCycle As Object
-            Dim kAddress As Object = item.Count
-            For jCycle = 0 To kAddress - 1
+            Dim nCount As Object = item.Count
+            For jCycle = 0 To nCount - 1
                 sResult &= item.Item(jCycle).ToString()
-                If jCycle < (kAddress - 1) Then
+                If jCycle < (nCount - 1) Then
                     sResult &= "; "
                 End If
             Next jCycle

@@ -25,11 +25,11 @@ Friend Class CWordRange
         r.m_sFirst = CStr(CMath.Maximum(Convert.ToInt32(r2.m_sFirst), Convert.ToInt32(m_sFirst)))
 
 
-        Dim r2m_sLast As Integer = Convert.ToInt32(r2.m_sLast)
-        If r2m_sLast < 0 Then r2m_sLast = MAXVALUE
-        Dim r1m_sLast As Integer = Convert.ToInt32(m_sLast)
-        If r1m_sLast < 0 Then r1m_sLast = MAXVALUE
-        r.m_sLast = CStr(CMath.Minimum(r2m_sLast, r1m_sLast))
+        Dim nLast2 As Integer = Convert.ToInt32(r2.m_sLast)
+        If nLast2 < 0 Then nLast2 = MAXVALUE
+        Dim nLast1 As Integer = Convert.ToInt32(m_sLast)
+        If nLast1 < 0 Then nLast1 = MAXVALUE
+        r.m_sLast = CStr(CMath.Minimum(nLast2, nLast1))
 
         If Convert.ToInt32(r.m_sFirst) > Convert.ToInt32(r.m_sLast) Then
             Return (Nothing)

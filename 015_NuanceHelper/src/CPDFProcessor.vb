@@ -228,7 +228,7 @@ Class CPDFProcessor : Inherits CCommon
         Dim sDefaultPrinterBackup As String = ""
         Dim nFromPage As Integer
         Dim nToPage As Integer
-        Dim nTotalQuantityOfPages As Integer
+        Dim nRangesQuantity As Integer
         Dim nRangeIndex As Integer
         Dim nCopyNumber As Integer
         Dim nPageNoCounter As Integer
@@ -247,10 +247,10 @@ Class CPDFProcessor : Inherits CCommon
             End If '///' If (Not QuickSetDefaultPrinter(m_sPrinterName)) Then
 
             'Process all the ranges declared in collection:
-            nTotalQuantityOfPages = m_PagesRange.GetItemsQuantity()
+            nRangesQuantity = m_PagesRange.GetItemsQuantity()
 
             ' With no ranges nothing prints, yet the default is restored and True returned.
-            If (nTotalQuantityOfPages > 0) Then
+            If (nRangesQuantity > 0) Then
 
                 Dim nPageCount As Object
                 nPageCount = NuanceDoc.GetDDDoc.GetNumPages()
@@ -261,7 +261,7 @@ Class CPDFProcessor : Inherits CCommon
                     'print from ranges first, and for required time:
                     For nCopyNumber = 1 To m_nCopiesToPrint
                         'process only for one copy  for each range:
-                        For nRangeIndex = 0 To nTotalQuantityOfPages - 1 Step 1
+                        For nRangeIndex = 0 To nRangesQuantity - 1 Step 1
                             ' Ranges are 1-based; range 3-5 becomes pages 2..4, and a first page
                             ' below 1 is clamped to page 1.
                             nFromPage = CMath.Maximum(1, m_PagesRange.GeItem(nRangeIndex).m_nFirst) - 1 '0-based page numbers
@@ -291,7 +291,7 @@ Class CPDFProcessor : Inherits CCommon
                     ' Uncollated: one single-page job per page, each page repeated per copy
                     ' before the next page. Range 1-2 with 2 copies gives pages 1, 1, 2, 2 as
                     ' four jobs.
-                    For nRangeIndex = 0 To nTotalQuantityOfPages - 1 Step 1
+                    For nRangeIndex = 0 To nRangesQuantity - 1 Step 1
                         nFromPage = CMath.Maximum(1, m_PagesRange.GeItem(nRangeIndex).m_nFirst) - 1 '0-based page numbers
                         nToPage = m_PagesRange.GeItem(nRangeIndex).m_nLast - 1
 

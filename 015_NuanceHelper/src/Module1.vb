@@ -2,12 +2,12 @@ Module Module1
 
     Sub Main()
 
-        Dim currDoc As New CPDFProcessor
+        Dim objPDFProcessor As New CPDFProcessor
         ' A failed argument parse skips printing and reaches the False call.
-        If (currDoc.NuanceHelperLoadCMD()) Then
-            currDoc.CloseHelperApp(currDoc.ProcessPDFFile())
+        If (objPDFProcessor.NuanceHelperLoadCMD()) Then
+            objPDFProcessor.CloseHelperApp(objPDFProcessor.ProcessPDFFile())
         End If '///' If (NuanceHelperLoadCMD()) Then
-        currDoc.CloseHelperApp(False)
+        objPDFProcessor.CloseHelperApp(False)
 
     End Sub '///' Sub Main()
 
